@@ -1,0 +1,21 @@
+#Region " Imports "
+
+Option Strict On
+Imports System.ComponentModel
+Imports System
+Imports System.Math
+Imports System.Drawing.Color
+Imports System.Environment
+Imports Microsoft.VisualBasic
+Imports Microsoft.Win32
+
+#End Region
+
+Partial Public Class CTR
+    Inherits System.Windows.Forms.Form
+
+#Region "Form Designer Variables"
+
+#End Region
+
+End Class
