@@ -7,6 +7,11 @@ Imports System.IO                                           'Enable File Writing
 Partial Public Class CTR
     Inherits System.Windows.Forms.Form
 
+    ''' <summary>
+    ''' True while the controls are usable; ProcessLock switches it.
+    ''' </summary>
+    Private blLocked As Boolean = True
+
 #Region "UI Controls - Core"
 
     Private Sub SaveLogFile()
@@ -293,6 +298,23 @@ closeSaveFile:
         mnuDDMMYYYY.Checked = False
         mnuYYYYMMDD.Checked = False
         mnuYYYYDDMM.Checked = True
+        SaveIniFile()
+    End Sub
+
+    ''' <summary>
+    ''' One decimal separator stays checked; list offsets follow it.
+    ''' </summary>
+    Private Sub mnuDecimalPeriod_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDecimalPeriod.Click
+        mnuDecimalPeriod.Checked = True
+        mnuDecimalComma.Checked = False
+        mnuDecimalEquals.Text = "Decimal = ."
+        SaveIniFile()
+    End Sub
+
+    Private Sub mnuDecimalComma_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDecimalComma.Click
+        mnuDecimalPeriod.Checked = False
+        mnuDecimalComma.Checked = True
+        mnuDecimalEquals.Text = "Decimal = ,"
         SaveIniFile()
     End Sub
 

@@ -200,6 +200,34 @@ InLineProblem:
 
     End Sub
 
+    ''' <summary>
+    ''' Puts a frequency in the 12-character display form, e.g. "  14.250.000". Digits alone are Hz
+    ''' from 7 digits up ("14250000") and MHz below that ("146"); with a point or comma the text is
+    ''' MHz ("146.520", "146,52"), and a second point ends the kHz ("14.025.0" is 14.025.000).
+    ''' </summary>
+    Private Sub FormatFreq(ByRef freq As String)
+        Dim stMHz, stKHz As String
+        Dim inDot As Integer
+
+        stMHz = Trim(freq).Replace(",", ".")
+        stKHz = ""
+        inDot = InStr(stMHz, ".")
+        If inDot > 0 Then
+            stKHz = Mid(stMHz, inDot + 1)
+            stMHz = Mid(stMHz, 1, inDot - 1)
+            inDot = InStr(stKHz, ".")
+            If inDot > 0 Then stKHz = Mid(stKHz, 1, inDot - 1).PadLeft(3, "0"c) & Mid(stKHz, inDot + 1)
+        ElseIf stMHz.Length >= 7 Then
+            stKHz = Mid(stMHz, stMHz.Length - 5)
+            stMHz = Mid(stMHz, 1, stMHz.Length - 6)
+        End If
+        ' Only digits count, so a stray character cannot stop the display.
+        UnformatFreq(stMHz)
+        UnformatFreq(stKHz)
+        stKHz = Mid(stKHz & "000000", 1, 6)
+        freq = Convert.ToString(CLng(Val(stMHz & ""))).PadLeft(4) & "." & Mid(stKHz, 1, 3) & "." & Mid(stKHz, 4, 3)
+    End Sub
+
     Public Sub Wait4Rx()
         ' Waits only when a reply is expected. Polling is stopped so no new request goes out.
         ' DoEvents lets the timeout timer fire and set boTimeout.
@@ -254,7 +282,7 @@ InLineProblem:
         End Try
     End Sub
 
-    Private Sub ChkFilesModified(ByVal fail As Boolean)
+    Private Sub ChkFilesModified(ByRef fail As Boolean)
         Dim msgRtn As MsgBoxResult
 
         fail = False
@@ -329,6 +357,23 @@ InLineProblem:
 
     Private Sub mnuCom8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCom8.Click
         SetMnuComCheck(8)
+    End Sub
+
+    ''' <summary>
+    ''' The host address and port are typed on the key pad; btnOK_Click takes them as host mode.
+    ''' </summary>
+    Private Sub mnuHostAdrs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHostAdrs.Click
+        txtFreqInput.Text = stHostAdrs
+        txtKeyPadReturnType.Text = "HOSTADRS"
+        lblKeyPad.Text = "HOST ADDRESS"
+        EnableKeyPad()
+    End Sub
+
+    Private Sub mnuHostPort_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHostPort.Click
+        txtFreqInput.Text = stHostPort
+        txtKeyPadReturnType.Text = "HOSTPORT"
+        lblKeyPad.Text = "HOST PORT"
+        EnableKeyPad()
     End Sub
 
     Private Sub mnu38400_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu38400.Click

@@ -646,9 +646,9 @@ exit_sub:
 									Next code
 									strTemp = Trim(strTemp)
 									txtLogEditQTH.Text = strTemp
-									tabLogEditQTH.BringToFront()
+									tabLogEdit.SelectedTab = tabLogEditQTH
 									DelayTime(500)
-									tabLogEditQSO.BringToFront()
+									tabLogEdit.SelectedTab = tabLogEditQSO
 								End If
 							End If
 						Else

@@ -7,6 +7,11 @@ Imports System.Data
 Partial Public Class CTR
     Inherits System.Windows.Forms.Form
 
+    ''' <summary>
+    ''' True while EditList runs, so the editor is not reloaded from inside itself.
+    ''' </summary>
+    Private p As Boolean
+
     Private Sub SendList2Radio(ByVal source As String)
         '*****************************************************************************************************
         ' SendList2Radio: Transfers a list item to the radio.
@@ -421,11 +426,11 @@ Send2TxrEnd:
                 Call freqList.Rows(grdList.CurrentRowIndex).Delete()
                 grdList.CurrentRowIndex = freqList.Rows.Count - 1
             Case "SAVE"
-                tabControl.BringToFront()
+                tabCtrl.SelectedTab = tabControl
                 Call freqList.Rows(grdList.CurrentRowIndex).Delete()
                 grdList.CurrentRowIndex = freqList.Rows.Count - 1
             Case "EDIT"
-                tabControl.BringToFront()
+                tabCtrl.SelectedTab = tabControl
         End Select
         pnlEditList.Visible = False
         DisableKeyPad()
@@ -628,7 +633,7 @@ Send2TxrEnd:
         pnlEditList.Visible = False
         '
         If txtEditReturn.Text = "EDIT" Then
-            tabControl.BringToFront()
+            tabCtrl.SelectedTab = tabControl
             tabCtrl.Refresh()
         End If
         DisableKeyPad()

@@ -73,7 +73,7 @@ Partial Public Class CTR
         currentMode = UCase(txtEditReturn.Text)
         ' Only SAVE and EDIT return to the control tab after the update. ADD stays on the list.
         If currentMode = "SAVE" Or currentMode = "EDIT" Then
-            tabControl.BringToFront()
+            tabCtrl.SelectedTab = tabControl
         End If
 
     End Sub
@@ -338,7 +338,7 @@ Partial Public Class CTR
     ''' the notes with the UTC time.
     ''' </summary>
     Private Sub AddFreq2List(ByVal saveCurrent As Integer)
-        If saveCurrent <> 2 Then tabList.BringToFront()
+        If saveCurrent <> 2 Then tabCtrl.SelectedTab = tabList
 
         ' An empty or all-blank regKey limits the list to 3 rows. The fourth add is refused and no
         ' row is added.
@@ -444,7 +444,7 @@ Partial Public Class CTR
 
     Private Sub btnCtrlEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCtrlEdit.Click
         txtEditReturn.Text = "EDIT"
-        tabList.BringToFront()
+        tabCtrl.SelectedTab = tabList
         ' The refresh repaints the tabs before EditList runs.
         tabCtrl.Refresh()
         EditList()
@@ -730,5 +730,50 @@ Partial Public Class CTR
         DelayTime(100)
 
     End Sub
+    ''' <summary>
+    ''' Draws the 256 scope bins across picScope, the tuned frequency in the middle. The bottom of
+    ''' vscScopeSens (8) shows the full 0-255 range; each step up doubles the gain.
+    ''' </summary>
+    Private Sub picScope_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picScope.Paint
+        Dim x, inBin, inHeight As Integer
+        Dim inFull As Integer = 1 << vscScopeSens.Value
+        Dim scopePen As New Pen(Color.Lime)
+
+        With picScope
+            For x = 0 To .Width - 1
+                inBin = (x * arPCRScope.Count) \ .Width
+                inHeight = Math.Min(.Height, (Convert.ToInt32(arPCRScope(inBin)) * .Height) \ inFull)
+                e.Graphics.DrawLine(scopePen, x, .Height, x, .Height - inHeight)
+            Next
+            e.Graphics.DrawLine(Pens.Red, .Width \ 2, 0, .Width \ 2, 6)
+        End With
+        scopePen.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' A tap on the scope tunes to that point, its offset from the middle in half spans.
+    ''' </summary>
+    Private Sub picScope_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles picScope.Click
+        Dim inX As Integer = CType(e, MouseEventArgs).X
+        SetScopeFreq(CSng(inX - picScope.Width \ 2) / (picScope.Width \ 2))
+    End Sub
+
+    ''' <summary>
+    ''' "-" shows each sweep as it comes, "^" holds every bin's peak.
+    ''' </summary>
+    Private Sub btnScopeHold_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnScopeHold.Click
+        If btnScopeHold.Text = "-" Then
+            btnScopeHold.Text = "^"
+            btnScopeHold.BackColor = Color.Yellow
+        Else
+            btnScopeHold.Text = "-"
+            btnScopeHold.BackColor = Color.LightGreen
+        End If
+    End Sub
+
+    Private Sub vscScopeSens_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles vscScopeSens.ValueChanged
+        picScope.Invalidate()
+    End Sub
+
 
 End Class

@@ -4,6 +4,11 @@ Option Explicit On
 Partial Public Class CTR
 	Inherits System.Windows.Forms.Form
 
+	''' <summary>
+	''' The last beacon call spoken.
+	''' </summary>
+	Private strName As String = ""
+
 #Region "Main Form Specific Code"
 
 	Private Sub CalcBeaconPtr()

@@ -214,6 +214,35 @@ BuffErr:
         If socRadio.Connected = False Then RadioTCPIPConn(False)
     End Sub
 
+    ''' <summary>
+    ''' Host mode: connects socRadio to stHostAdrs:stHostPort and reads it with tmrSocRadio, or turns
+    ''' the radio off and closes the socket.
+    ''' </summary>
+    Private Sub RadioTCPIPConn(ByVal connect As Boolean)
+        If connect Then
+            RadioSocConnect(stHostAdrs, Convert.ToInt32(Val(stHostPort)))
+            If Not socRadio Is Nothing AndAlso socRadio.Connected Then
+                tmrSocRadio.Enabled = True
+                SetCtrlState(True)
+                stDefaultNote = "On-line: " & stHostAdrs & ":" & stHostPort
+                lblNotes.Text = stDefaultNote
+            Else
+                SetCtrlState(False)
+            End If
+        Else
+            CloseRadio()
+            tmrSocRadio.Enabled = False
+            Try
+                socRadio.Shutdown(SocketShutdown.Both)
+                socRadio.Close()
+            Catch
+            End Try
+            SetCtrlState(False)
+        End If
+        stRxType = ""
+        SaveIniFile()
+    End Sub
+
     Private Sub ChkBandPlan(ByVal freq As String)
         ' This sub updates the mode and FM tone box visibility to
         ' match the BAND PLAN.
@@ -387,6 +416,10 @@ BuffErr:
         CloseProgram()
 
         Application.Exit()
+    End Sub
+
+    Private Sub mnuAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAbout.Click
+        MsgBox("CTR-Rcvr " & stVersion & vbCr & vbCr & "Icom PCR1000 receiver control" & vbCr & "for the Pocket PC.", , "About CTR-Rcvr")
     End Sub
 
     Private Sub mnuLoadDXLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLoadDXLog.Click

@@ -76,11 +76,11 @@ Partial Public Class CTR
 
         'Depending on source of Edit, bring appropriate tab to front
         If Mid(txtLogEditReturn.Text, 1, 8) = "SAVECTRL" Then
-            tabControl.BringToFront()
+            tabCtrl.SelectedTab = tabControl
         ElseIf txtLogEditReturn.Text = "SAVEDX_0" Then
-            tabDX.BringToFront()
+            tabCtrl.SelectedTab = tabDX
         ElseIf txtLogEditReturn.Text = "SAVEDX_1" Then
-            tabDX.BringToFront()
+            tabCtrl.SelectedTab = tabDX
             ' The "_1" return tag also turns auto call lookup back on.
             mnuDXAutoCallLookup.Checked = True
         End If
@@ -93,7 +93,7 @@ Partial Public Class CTR
         Dim boAddRow As Boolean
 
         'This sub writes the lbl values to a new entry
-        tabLog.BringToFront()
+        tabCtrl.SelectedTab = tabLog
         ' A blank or whitespace regKey counts as unregistered, and then no entry is added once
         ' three rows exist.
         If Trim(regKey) = "" And logList.Rows.Count >= 3 Then
@@ -261,11 +261,11 @@ Partial Public Class CTR
         Try
             'Bring the appropriate tab to front
             If Mid(txtLogEditReturn.Text, 1, 8) = "SAVECTRL" Then
-                tabControl.BringToFront()
+                tabCtrl.SelectedTab = tabControl
             ElseIf UCase(txtLogEditReturn.Text) = "SAVEDX_0" Then
-                tabDX.BringToFront()
+                tabCtrl.SelectedTab = tabDX
             ElseIf UCase(txtLogEditReturn.Text) = "SAVEDX_1" Then
-                tabDX.BringToFront()
+                tabCtrl.SelectedTab = tabDX
                 mnuDXAutoCallLookup.Checked = True
             End If
 
@@ -463,7 +463,7 @@ Partial Public Class CTR
         End If
 
         If Mid(txtLogEditReturn.Text, 1, 8) = "SAVECTRL" Then
-            tabControl.BringToFront()
+            tabCtrl.SelectedTab = tabControl
             inpPanel.Enabled = False
         ElseIf UCase(txtLogEditReturn.Text) = "EDIT" Then
             inpPanel.Enabled = False

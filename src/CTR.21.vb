@@ -27,6 +27,7 @@ Partial Public Class CTR
         ' nothing is changed.
         Call ChkFilesModified(boFileReq)
         If boFileReq Then
+            boNoRecurse = False
             Exit Sub
         End If
 

@@ -19,6 +19,16 @@ Imports System.Text
 Partial Public Class CTR
     Inherits System.Windows.Forms.Form
 
+    ''' <summary>
+    ''' DX spots received while unregistered; the demo allows 3.
+    ''' </summary>
+    Private cntDXSpots As Integer
+    Private blnScanChkBusy As Boolean
+    ''' <summary>
+    ''' The last DX call announced, so a repeated spot is not spoken again.
+    ''' </summary>
+    Private AnncCall As String = ""
+
 #Region " DX Cluster Routines "
     Private Sub DXSocConnect(ByVal server As String, ByVal port As Int32)
         server = Trim(server) 'remove trailing spaces
@@ -92,6 +102,46 @@ Partial Public Class CTR
 ExitSub:
         lstLog.ValueMember = "" 'clear method reference flag
     End Sub
+    ''' <summary>
+    ''' Connects socDX to the cluster chosen in cboDXClstrAdrs ("host" or "host:port", telnet port
+    ''' 23 by default) and reads it with tmrSocDX, or closes it.
+    ''' </summary>
+    Private Sub DXClstrConn(ByVal connect As Boolean)
+        Dim stAdrs As String = Trim(cboDXClstrAdrs.Text)
+        Dim inPort As Integer = 23
+
+        If connect Then
+            If InStr(stAdrs, ":") > 0 Then
+                inPort = Convert.ToInt32(Val(Mid(stAdrs, InStr(stAdrs, ":") + 1)))
+                stAdrs = Mid(stAdrs, 1, InStr(stAdrs, ":") - 1)
+            End If
+            DXSocConnect(stAdrs, inPort)
+            If Not socDX Is Nothing AndAlso socDX.Connected Then
+                tmrSocDX.Enabled = True
+                With btnDXClstrConn
+                    .Text = "Disconnect"
+                    .BackColor = Color.Red
+                    .ForeColor = Color.White
+                End With
+                btnDXClstrTx.Enabled = True
+            End If
+        Else
+            tmrSocDX.Enabled = False
+            Try
+                socDX.Shutdown(SocketShutdown.Both)
+                socDX.Close()
+                lstLog.Items.Add(">> Telnet session closed")
+            Catch
+            End Try
+            With btnDXClstrConn
+                .Text = "Connect"
+                .BackColor = Color.LightGreen
+                .ForeColor = Color.Black
+            End With
+            btnDXClstrTx.Enabled = False
+        End If
+    End Sub
+
     Private Sub DXSocTxRx(ByVal txt As String)
         Dim GoodLine As String
 
@@ -375,6 +425,63 @@ SkipScan:
                 End If
             End If
         End If
+    End Sub
+    Private Sub mnuDXClstrAddTxData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrAddTxData.Click
+        Dim inTxt As String
+        inpPanel.Enabled = True
+        inTxt = InputBox("Add new DX Cluster Tx data...", "New Tx Data")
+        If inTxt.Length > 0 Then
+            cboDXClstrTxData.Items.Add(inTxt)
+            cboDXClstrTxData.SelectedIndex = cboDXClstrTxData.Items.Count - 1
+        End If
+        inpPanel.Enabled = False
+    End Sub
+    Private Sub mnuDXClstrEditTxData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrEditTxData.Click
+        Dim dupIdx As Integer = cboDXClstrTxData.SelectedIndex
+        Dim inTxt As String
+        ' With no entry selected there is nothing to edit.
+        If dupIdx < 0 Then Exit Sub
+        inpPanel.Enabled = True
+        inTxt = InputBox("Edit DX Cluster Tx data...", "Edit Tx Data", Convert.ToString(cboDXClstrTxData.SelectedItem))
+        If inTxt.Length > 0 Then
+            cboDXClstrTxData.Items.Item(dupIdx) = inTxt
+            cboDXClstrTxData.SelectedIndex = dupIdx
+        End If
+        inpPanel.Enabled = False
+    End Sub
+    Private Sub mnuDXClstrDelTxData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrDelTxData.Click
+        Dim selIdx As Integer = cboDXClstrTxData.SelectedIndex
+        If selIdx > -1 Then
+            If MsgBox("Delete " + cboDXClstrTxData.Text + "?", MsgBoxStyle.YesNo, "Delete Tx Data Entry") = MsgBoxResult.Yes Then
+                cboDXClstrTxData.Items.RemoveAt(selIdx)
+                If selIdx <= cboDXClstrTxData.Items.Count - 1 Then
+                    cboDXClstrTxData.SelectedIndex = selIdx
+                ElseIf cboDXClstrTxData.Items.Count > 0 Then
+                    cboDXClstrTxData.SelectedIndex = 0
+                End If
+            End If
+        End If
+    End Sub
+    Private Sub cboDXClstrAdrs_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboDXClstrAdrs.SelectedIndexChanged
+        ' A chosen address can be connected to.
+        btnDXClstrConn.Enabled = cboDXClstrAdrs.SelectedIndex > -1 Or tmrSocDX.Enabled
+    End Sub
+    Private Sub cboDXClstrTxData_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboDXClstrTxData.GotFocus
+        inpPanel.Enabled = True
+    End Sub
+    Private Sub btnDXClstrConn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDXClstrConn.Click
+        DXClstrConn(Not tmrSocDX.Enabled)
+    End Sub
+    Private Sub btnDXClstrTx_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDXClstrTx.Click
+        If tmrSocDX.Enabled Then DXSocTxRx(txtDXClstrTxData.Text)
+    End Sub
+    Private Sub tmrSocDX_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrSocDX.Tick
+        ' A tick that comes while a message of the last read is open waits for it.
+        Static boBusy As Boolean
+        If boBusy Then Exit Sub
+        boBusy = True
+        DXSocTxRx("")
+        boBusy = False
     End Sub
     Private Sub lstLog_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstLog.SelectedIndexChanged
         Dim DXFreq, DXCall, DXNote As String

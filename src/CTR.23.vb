@@ -51,6 +51,41 @@ Partial Public Class CTR
     End Structure
 
 
+    ''' <summary>
+    ''' Registers the KeysHardware keys as hot keys of the message window, with the key code as the
+    ''' id, so the OS sends WM_HOTKEY for them; the hardware buttons are first freed from the shell.
+    ''' </summary>
+    Public Class RegisterHKeys
+        Private Declare Function RegisterHotKey Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal id As Integer, ByVal fsModifiers As Integer, ByVal vk As Integer) As Integer
+        Private Declare Function UnregisterHotKey Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal id As Integer) As Integer
+        Private Declare Function UnregisterFunc1 Lib "coredll.dll" (ByVal fsModifiers As Integer, ByVal id As Integer) As Integer
+        Private Shared hWndKeys As IntPtr
+
+        ''' <summary>
+        ''' The hardware buttons 1-4 come with the Windows modifier; "windows" and "none" are no keys.
+        ''' </summary>
+        Public Shared Sub RegisterRecordKey(ByVal hWnd As IntPtr)
+            Dim inModifier As Integer
+            hWndKeys = hWnd
+            For Each key As KeysHardware In [Enum].GetValues(GetType(KeysHardware))
+                If key <> KeysHardware.windows And key <> KeysHardware.none Then
+                    inModifier = 0
+                    If key >= KeysHardware.hwBtn1 Then inModifier = KeysHardware.windows
+                    UnregisterFunc1(inModifier, key)
+                    RegisterHotKey(hWnd, key, inModifier, key)
+                End If
+            Next
+        End Sub
+
+        Public Shared Sub UnRegisterRecordKey()
+            If hWndKeys = IntPtr.Zero Then Exit Sub
+            For Each key As KeysHardware In [Enum].GetValues(GetType(KeysHardware))
+                If key <> KeysHardware.windows And key <> KeysHardware.none Then UnregisterHotKey(hWndKeys, key)
+            Next
+            hWndKeys = IntPtr.Zero
+        End Sub
+    End Class
+
 #End Region
 
     ''' <summary>

@@ -16,6 +16,8 @@ Partial Public Class CTR
 
 #Region "Form Designer Variables"
 
+    Private components As System.ComponentModel.IContainer
+
 #End Region
 
 End Class

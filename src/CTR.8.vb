@@ -26,10 +26,10 @@ Partial Public Class CTR
         Me.Text = "CTR-Rcvr " & stVersion
         testLic.LicenseKey = "YOUR-SERIALNET-LICENSE-KEY"
 
-        ' CodeBase gives the running program's file path. For example, "\Program
-        ' Files\CTR\CTR.exe" gives stRootPath "\Program Files\CTR\", with the trailing backslash
-        ' ready for file names to be appended.
-        strPath = System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase()
+        ' CodeBase gives the running program's location as a URL, and its local path is the file
+        ' path. For example, "\Program Files\CTR\CTR.exe" gives stRootPath "\Program Files\CTR\",
+        ' with the trailing backslash ready for file names to be appended.
+        strPath = New Uri(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase()).LocalPath
         strDir = System.IO.Path.GetDirectoryName(strPath)
         stRootPath = strDir & "\"
 
@@ -870,6 +870,14 @@ DemoMode:
         Call SetBandRange()
         Call SetVFOModeArray()
         inpPanel.Enabled = False
+    End Sub
+
+    ''' <summary>
+    ''' The registration check. The key algorithm is not part of this source, so no key is
+    ''' accepted and the program runs as the demo, with all its limits.
+    ''' </summary>
+    Private Sub ChkLicense(ByRef boLicErr As Boolean)
+        boLicErr = True
     End Sub
 
 #End Region

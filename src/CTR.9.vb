@@ -642,4 +642,274 @@ AddDigit:
 
     End Sub
 
+    ''' <summary>
+    ''' Sends one PCR1000 command, CR LF ended, over the serial port or in host mode over socRadio,
+    ''' and waits for its reply: a query ("?") is answered with its own two letters, a set command
+    ''' with G000. While the radio reports by itself (boStreaming) set commands get no reply and
+    ''' nothing is waited for. With no port or socket open, or another radio, nothing is sent.
+    ''' </summary>
+    Private Sub TxPCRMsg(ByVal msg As String)
+        If cboModel.Text <> "PCR1000" Then Exit Sub
+        If boComMode Then
+            If socRadio Is Nothing OrElse Not socRadio.Connected Then Exit Sub
+        ElseIf Not SerialPort.Enabled Then
+            Exit Sub
+        End If
+
+        DisablePolling()
+        stEndTrigger = vbLf
+        If Mid(msg, msg.Length, 1) = "?" Then
+            SerialPort.StartTrigger = Mid(msg, 1, 2)
+            inExpectedRx = 6
+        Else
+            SerialPort.StartTrigger = "G0"
+            If Not boStreaming Then inExpectedRx = 6
+        End If
+        If mnuRadioDiagnostics.Checked Then Save2DXLog("Tx: " & msg, False)
+
+        Try
+            If boComMode Then
+                RadioSocTxRx(System.Text.Encoding.ASCII.GetBytes(msg & vbCrLf), True)
+            Else
+                SerialPort.Write(msg & vbCrLf)
+            End If
+        Catch
+            inExpectedRx = 0
+        End Try
+        Wait4Rx()
+    End Sub
+
+    ''' <summary>
+    ''' Two hex digits, the form of every PCR1000 level and tone value.
+    ''' </summary>
+    Private Function PCRHex(ByVal value As Integer) As String
+        PCRHex = Hex(value)
+        If PCRHex.Length < 2 Then PCRHex = "0" & PCRHex
+    End Function
+
+    ''' <summary>
+    ''' Tunes the radio (K0: 10 digits of Hz, the mode of cboMode, the filter of cboFilter), shows
+    ''' the frequency in txtFreq and lets FormatRxFreq update the name, memory, band and VFO.
+    ''' </summary>
+    Private Sub TxFreq(ByVal freq As String)
+        Dim stHz As String
+        Dim stMode As String
+
+        FormatFreq(freq)
+        stHz = freq
+        UnformatFreq(stHz)
+        Select Case cboRadio.SelectedIndex
+            Case inIcom
+                If cboModel.Text = "PCR1000" Then
+                    ' PCR1000 modes: LSB 00, USB 01, AM 02, CW 03, FM 05, wide FM 06.
+                    Select Case cboMode.SelectedIndex
+                        Case 4
+                            stMode = "05"
+                        Case 5
+                            stMode = "06"
+                        Case Is > 0
+                            stMode = "0" & cboMode.SelectedIndex
+                        Case Else
+                            stMode = "00"
+                    End Select
+                    TxPCRMsg("K0" & stHz.PadLeft(10, "0"c) & stMode & "0" & Math.Max(cboFilter.SelectedIndex, 0) & "00")
+                End If
+        End Select
+        txtFreq.Text = freq
+        FormatRxFreq(freq)
+    End Sub
+
+    ''' <summary>
+    ''' Tone squelch: J51 with the tone's number in the PCR1000 list, 00 for no tone.
+    ''' </summary>
+    Private Sub TxTone()
+        Dim inTone As Integer = 0
+        If cboToneType.SelectedIndex > 0 And cboTone.SelectedIndex > 0 Then inTone = cboTone.SelectedIndex
+        TxPCRMsg("J51" & PCRHex(inTone))
+    End Sub
+
+    Private Sub SetVolume()
+        TxPCRMsg("J40" & PCRHex(tbrVolume.Value))
+    End Sub
+
+    Private Sub SetSquelch()
+        TxPCRMsg("J41" & PCRHex(tbrSquelch.Value))
+    End Sub
+
+    ''' <summary>
+    ''' IF shift 128 (hex 80) is the middle.
+    ''' </summary>
+    Private Sub SetIFShift()
+        TxPCRMsg("J43" & PCRHex(tbrIFShift.Value))
+    End Sub
+
+    ''' <summary>
+    ''' The band scope runs while a Scope or Seek scan runs: pnlScope shows, the radio reports by
+    ''' itself and sweeps 256 bins of one slider step each around the tuned frequency (ME0000, 1,
+    ''' span and step in Hz, 10 digits each). Otherwise the scope is turned off.
+    ''' </summary>
+    Private Sub SetScope()
+        Dim inCntr As Integer
+        Dim stStep As String = Convert.ToString(inSliderRes).PadLeft(10, "0"c)
+        Dim stSpan As String = Convert.ToString(256L * inSliderRes).PadLeft(10, "0"c)
+
+        If inScanning <> 0 And (cboScanType.SelectedIndex = inScanScope Or cboScanType.SelectedIndex = inScanSeek) Then
+            For inCntr = 0 To arPCRScope.Count - 1
+                arPCRScope(inCntr) = 0
+            Next
+            With pnlScope
+                .Visible = True
+                .BringToFront()
+            End With
+            SetPCRMode(True)
+            TxPCRMsg("ME00001" & stSpan & stStep)
+            btnCtrlScan.Text = "SCOPE"
+        Else
+            pnlScope.Visible = False
+            TxPCRMsg("ME00000" & stSpan & stStep)
+        End If
+        picScope.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' Retunes by offset times half the scope's span, so -1 and 1 are its edges.
+    ''' </summary>
+    Private Sub SetScopeFreq(ByVal offset As Single)
+        Dim stHz As String = txtFreq.Text
+        Dim lnHz As Long
+
+        UnformatFreq(stHz)
+        If stHz = "" Then Exit Sub
+        lnHz = Convert.ToInt64(stHz) + Convert.ToInt64(offset * 128 * inSliderRes)
+        lnHz = Convert.ToInt64(Math.Round(lnHz / inSliderRes)) * inSliderRes
+        If lnHz < 10000 Then Exit Sub
+        ProcessFreqChange(Convert.ToString(lnHz).PadLeft(7, "0"c))
+    End Sub
+
+    ''' <summary>
+    ''' On-line the radio and model stay fixed, the VFO, A=B, Log and Btn buttons show and the radio
+    ''' is initialised. Off-line they hide again, and chkOnLine is cleared if it is still checked,
+    ''' as when the port or socket did not open.
+    ''' </summary>
+    Private Sub SetCtrlState(ByVal onLine As Boolean)
+        cboRadio.Enabled = Not onLine
+        cboModel.Enabled = Not onLine
+        btnVFO.Visible = onLine
+        btnAB.Visible = onLine
+        btnCtrlLog.Visible = onLine
+        btnBtnBar.Visible = onLine
+        If onLine Then
+            dtOnLine = DateTime.UtcNow
+            InitializeRadio()
+        Else
+            stDefaultNote = "Off-line"
+            lblNotes.Text = stDefaultNote
+            lblSMtr.Text = ""
+            prgSMtr.Value = 0
+            If chkOnLine.Checked Then chkOnLine.Checked = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' When the radio went on-line; an unregistered copy stays on-line 5 minutes.
+    ''' </summary>
+    Private dtOnLine As Date
+
+    ''' <summary>
+    ''' Each tick: the demo's connection time, the history and DTMF timers, a frequency waiting in
+    ''' txtFreqScroll sent to the radio, one scan step (or a pause or hold counted down, in ms),
+    ''' and the status queries unless the radio reports by itself.
+    ''' </summary>
+    Private Sub tmrPoll_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrPoll.Tick
+        Static boBusy As Boolean
+        Static stHistoryFreq As String = ""
+        Static inLastScanning As Integer
+        Dim stHz, stStart, stEnd As String
+
+        If boBusy Then Exit Sub
+        boBusy = True
+
+        If chkOnLine.Checked And Trim(regKey) = "" And DateTime.UtcNow.Subtract(dtOnLine).TotalMinutes >= 5 Then
+            DisablePolling()
+            MsgBox("This program is not registered." & vbCr & _
+                   "It is limited to 5 minutes of connection time." & vbCr & vbCr & _
+                   "To register this program, visit" & vbCr & _
+                   "www.shareware-radio.example", MsgBoxStyle.OkOnly, "DEMO VERSION LIMIT")
+            chkOnLine.Checked = False
+            boBusy = False
+            Exit Sub
+        End If
+
+        inDTMFTimer += tmrPoll.Interval
+        ' A frequency kept for inMaxHistoryTimer goes into the history.
+        If txtFreq.Text <> stHistoryFreq Then
+            stHistoryFreq = txtFreq.Text
+            inHistoryTimer = 0
+        ElseIf inHistoryTimer < inMaxHistoryTimer Then
+            inHistoryTimer += tmrPoll.Interval
+        End If
+        If inHistoryTimer >= inMaxHistoryTimer And Trim(txtFreq.Text) <> "" Then ChkCBOHistory(txtFreq.Text)
+
+        If inScanning > 0 Then
+            ' A pause or hold runs out.
+            inScanning -= tmrPoll.Interval
+            If inScanning <= 0 Then inScanning = -1
+        ElseIf inScanning = -1 Then
+            Select Case cboScanType.SelectedIndex
+                Case inScanBeacon
+                    CalcBeaconPtr()
+                Case inScanRange
+                    stHz = txtFreq.Text
+                    stStart = txtScanStart.Text
+                    stEnd = txtScanEnd.Text
+                    UnformatFreq(stHz)
+                    UnformatFreq(stStart)
+                    UnformatFreq(stEnd)
+                    ' Past the end, or still on the start, the scan (re)starts at the start.
+                    If Val(stHz) <= Val(stStart) Or Val(stHz) >= Val(stEnd) Then
+                        SelectBand(txtScanStart.Text)
+                        ProcessFreqChange(txtScanStart.Text)
+                    Else
+                        vscMem.Value = -1
+                    End If
+                Case inScanBand
+                    vscMem.Value = -1
+                Case inScanHistory, inScanList, inScanListPriority
+                    vscMem.Value = 1
+                Case inScanSeek
+                    SetScopeFreq(1)
+            End Select
+        End If
+        ' A frequency picked from the history or a DX spot waits in txtFreqScroll until sent here.
+        If chkOnLine.Checked And txtFreqScroll.Visible And txtFreqScroll.Text <> txtFreq.Text Then
+            SelectBand(txtFreqScroll.Text)
+            TxFreq(txtFreqScroll.Text)
+        End If
+        ' A scan that stopped on a signal is kept in the list.
+        If inLastScanning = -1 And inScanning <> -1 And (inScanning > 0 Or boStreaming) And mnuSaveScanActivity.Checked Then AddFreq2List(2)
+        inLastScanning = inScanning
+
+        If chkOnLine.Checked And Not boStreaming And cboRadio.SelectedIndex = inIcom And cboModel.Text = "PCR1000" Then
+            TxPCRMsg("I1?")
+            TxPCRMsg("I0?")
+            If cboMode.SelectedIndex = 4 Then TxPCRMsg("I2?")
+            If chkDTMF.Checked Then TxPCRMsg("I3?")
+        End If
+        boBusy = False
+    End Sub
+
+    ''' <summary>
+    ''' A wait for a reply ends.
+    ''' </summary>
+    Private Sub tmrTimeout_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrTimeout.Tick
+        tmrTimeout.Enabled = False
+        inTimeOutCntr += 1
+        boTimeout = True
+    End Sub
+
+    Private Sub tmrSocRadio_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrSocRadio.Tick
+        RadioSocTxRx(Nothing, False)
+    End Sub
+
+
 End Class

@@ -374,6 +374,51 @@ EndSub:
     End Sub
 
 
+    ''' <summary>
+    ''' Sets a BlueRadios adapter's serial rate to SerialPort.BaudRate with the commands the Save
+    ''' button uses. A Roving Networks adapter (type 2) has a fixed rate.
+    ''' </summary>
+    Private Sub SetBlueBaud()
+
+        Dim blueBaud As String = ""
+
+        If cboBTType.SelectedIndex = 1 Then
+
+            Select Case SerialPort.BaudRate
+                Case 57600
+                    blueBaud = "236"
+                Case 38400
+                    blueBaud = "157"
+                Case 19200
+                    blueBaud = "79"
+                Case 9600
+                    blueBaud = "39"
+                Case 4800
+                    blueBaud = "20"
+                Case 2400
+                    blueBaud = "10"
+                Case 1200
+                    blueBaud = "5"
+            End Select
+
+            If blueBaud <> "" Then
+                With SerialPort
+                    .Write("+++" & vbCr)
+                    .Purge(True, True)
+                    DelayTime(300)
+                    .Write("ATSW20," & blueBaud & ",0,1,1" & vbCr)
+                    .Purge(True, True)
+                    DelayTime(300)
+                    .Write("ATURST" & vbCr)
+                    .Purge(True, True)
+                    DelayTime(300)
+                End With
+            End If
+
+        End If
+
+    End Sub
+
     Private Sub btnBluetoothExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBluetoothExit.Click
 
         inpPanel.Enabled = False
@@ -785,6 +830,89 @@ GetNextLogEntry:
         End Select
 
     End Sub
+    ''' <summary>
+    ''' Each level slider shows its value on its bar and sends it to the radio.
+    ''' </summary>
+    Private Sub tbrVolume_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbrVolume.ValueChanged
+
+        prgVolume.Value = tbrVolume.Value
+        SetVolume()
+
+    End Sub
+
+    Private Sub tbrSquelch_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbrSquelch.ValueChanged
+
+        prgSquelch.Value = tbrSquelch.Value
+        SetSquelch()
+
+    End Sub
+
+    Private Sub tbrIFShift_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbrIFShift.ValueChanged
+
+        prgIFShift.Value = tbrIFShift.Value
+        SetIFShift()
+
+    End Sub
+
+    ''' <summary>
+    ''' The DSP noise reducer level is J82.
+    ''' </summary>
+    Private Sub tbrDSP_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbrDSP.ValueChanged
+
+        prgDSP.Value = tbrDSP.Value
+        TxPCRMsg("J82" & PCRHex(tbrDSP.Value))
+
+    End Sub
+
+    Private Sub btnCenterPCRCtrls_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCenterPCRCtrls.Click
+
+        tbrIFShift.Value = 128
+
+    End Sub
+
+    ''' <summary>
+    ''' AGC J45, noise blanker J46, attenuator J47, DSP J81 and auto notch J83: 01 on, 00 off.
+    ''' </summary>
+    Private Sub chkAGC_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkAGC.CheckStateChanged
+
+        TxPCRMsg("J45" & PCRHex(Math.Abs(CInt(chkAGC.Checked))))
+
+    End Sub
+
+    Private Sub chkNB_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkNB.CheckStateChanged
+
+        TxPCRMsg("J46" & PCRHex(Math.Abs(CInt(chkNB.Checked))))
+
+    End Sub
+
+    Private Sub chkATT_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkATT.CheckStateChanged
+
+        TxPCRMsg("J47" & PCRHex(Math.Abs(CInt(chkATT.Checked))))
+
+    End Sub
+
+    Private Sub chkDSPOn_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDSPOn.CheckStateChanged
+
+        TxPCRMsg("J81" & PCRHex(Math.Abs(CInt(chkDSPOn.Checked))))
+
+    End Sub
+
+    Private Sub chkDSPNotch_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDSPNotch.CheckStateChanged
+
+        TxPCRMsg("J83" & PCRHex(Math.Abs(CInt(chkDSPNotch.Checked))))
+
+    End Sub
+
+    ''' <summary>
+    ''' DTMF digits are read into txtDTMF while checked, starting from an empty box.
+    ''' </summary>
+    Private Sub chkDTMF_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDTMF.CheckStateChanged
+
+        If chkDTMF.Checked Then txtDTMF.Text = ""
+        inDTMFTimer = 0
+
+    End Sub
+
     Private Sub mnuEnableHdwareBtns_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuEnableHdwareBtns.Click
 
         mnuEnableHdwareBtns.Checked = Not mnuEnableHdwareBtns.Checked

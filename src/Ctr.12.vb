@@ -714,6 +714,74 @@ Partial Public Class CTR
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' A band picked by the user tunes that band's last frequency on the active VFO; in beacon mode
+    ''' it tunes that band's beacon instead. Changes made by the code (ValueMember set) are ignored.
+    ''' </summary>
+    Private Sub cboBand_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboBand.SelectedIndexChanged
+        Dim stFreq As String
+
+        If cboBand.ValueMember <> "" Or cboBand.SelectedIndex < 0 Then Exit Sub
+        If btnCtrlScan.Text = "BECN" Then
+            SetScanMode(True)
+        ElseIf chkOnLine.Checked Then
+            If btnVFO.Text = "VFO-B" Then
+                stFreq = Convert.ToString(vfoFreqB(cboBand.SelectedIndex))
+            Else
+                stFreq = Convert.ToString(vfoFreqA(cboBand.SelectedIndex))
+            End If
+            FormatFreq(stFreq)
+            SelectBand(stFreq)
+            txtFreqScroll.Text = stFreq
+            txtFreqScroll.Visible = True
+            TxFreq(stFreq)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Switches between VFO-A and VFO-B and tunes the other VFO's last frequency.
+    ''' </summary>
+    Private Sub btnVFO_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnVFO.Click
+        Dim stFreq As String
+
+        If btnVFO.Text = "VFO-A" Then
+            btnVFO.Text = "VFO-B"
+            btnAB.Text = "A=B"
+            stFreq = Convert.ToString(vfoFreqB(vfoBandB))
+        Else
+            btnVFO.Text = "VFO-A"
+            btnAB.Text = "B=A"
+            stFreq = Convert.ToString(vfoFreqA(vfoBandA))
+        End If
+        FormatFreq(stFreq)
+        SelectBand(stFreq)
+        txtFreqScroll.Text = stFreq
+        txtFreqScroll.Visible = True
+        TxFreq(stFreq)
+    End Sub
+
+    ''' <summary>
+    ''' Copies the active VFO's band and frequency to the other VFO ("B=A" on VFO-A).
+    ''' </summary>
+    Private Sub btnAB_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAB.Click
+        If btnVFO.Text = "VFO-A" Then
+            vfoBandB = vfoBandA
+            vfoFreqB(vfoBandA) = vfoFreqA(vfoBandA)
+            vfoModeB(vfoBandA) = vfoModeA(vfoBandA)
+        Else
+            vfoBandA = vfoBandB
+            vfoFreqA(vfoBandB) = vfoFreqB(vfoBandB)
+            vfoModeA(vfoBandB) = vfoModeB(vfoBandB)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A new filter is sent with the frequency.
+    ''' </summary>
+    Private Sub cboFilter_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboFilter.SelectedIndexChanged
+        If cboBand.ValueMember = "" And chkOnLine.Checked And txtFreq.Text <> "" Then TxFreq(txtFreq.Text)
+    End Sub
+
     Private Sub cboSliderRes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboSliderRes.SelectedIndexChanged
         Dim stFreq As String
 
