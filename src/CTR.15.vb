@@ -261,6 +261,8 @@ JustExit:
                         ' space cannot be told apart from two addresses.
                         stTemp += cboDXClstrAdrs.GetItemText(cboDXClstrAdrs.Items(inPntr)) + " "
                     Next
+                    ' An empty line would end the reading of the file, so an empty list is a space.
+                    If stTemp = "" Then stTemp = " "
                     writer.WriteLine(stTemp)
                     writer.WriteLine(Convert.ToString(cboDXClstrAdrs.SelectedIndex))
 
@@ -270,6 +272,7 @@ JustExit:
                         ' containing ^ would split when read back.
                         stTemp += cboDXClstrTxData.GetItemText(cboDXClstrTxData.Items(inPntr)) + "^"
                     Next
+                    If stTemp = "" Then stTemp = " "
                     writer.WriteLine(stTemp)
 
                     stTemp = ""

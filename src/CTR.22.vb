@@ -464,7 +464,7 @@ SkipScan:
     End Sub
     Private Sub cboDXClstrAdrs_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboDXClstrAdrs.SelectedIndexChanged
         ' A chosen address can be connected to.
-        btnDXClstrConn.Enabled = cboDXClstrAdrs.SelectedIndex > -1 Or tmrSocDX.Enabled
+        btnDXClstrConn.Enabled = Trim(cboDXClstrAdrs.Text) <> "" Or tmrSocDX.Enabled
     End Sub
     Private Sub cboDXClstrTxData_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboDXClstrTxData.GotFocus
         inpPanel.Enabled = True
