@@ -410,7 +410,7 @@ closeSaveFile:
 
 #Region "Call History"
 
-    Private Sub chkUseCBOMode_CheckStateChanged(sender As Object, e As EventArgs) Handles chkUseCBOMode.CheckStateChanged
+    Private Sub chkUseCBOMode_CheckStateChanged(sender As Object, e As EventArgs) Handles chkUseCBOMode.CheckedChanged
         cboMode.Enabled = chkUseCBOMode.Checked
     End Sub
 

@@ -93,7 +93,7 @@ Partial Public Class CTR
 
 	End Sub
 
-	Private Sub chkListPriority_CheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkListPriority.CheckStateChanged
+	Private Sub chkListPriority_CheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkListPriority.CheckedChanged
 		' Removes the "*" only when it is the first character, then trims the space left behind.
 		If chkListPriority.Checked = False Then
 			If InStr(txtListName.Text, "*") = 1 Then

@@ -1348,6 +1348,9 @@ Partial Public Class CTR
         Me.Name = "CTR"
         Me.Text = "CTR-Rcvr"
         Me.Controls.AddRange(New Control() {Me.pnlKeyPad, Me.pnlBlueProgress, Me.pnlBluetooth, Me.chkOnLine, Me.tabCtrl})
+        ' Mono makes a control's window only when its tab is first shown, and a DataGrid takes no
+        ' current row before it has one, so the two grids get their windows here.
+        Dim grdWindows() As IntPtr = {Me.grdList.Handle, Me.grdLog.Handle}
         Me.ResumeLayout(False)
     End Sub
 

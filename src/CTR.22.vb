@@ -359,7 +359,7 @@ SkipScan:
         ' The request is sent only when turning the option on while the socket timer runs.
         If mnuGetPrevSpots.Checked And tmrSocDX.Enabled Then Call DXSocTxRx("SHOW/FDX")
     End Sub
-    Private Sub chkDXClstrScan4DX_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDXClstrScan4DX.CheckStateChanged
+    Private Sub chkDXClstrScan4DX_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDXClstrScan4DX.CheckedChanged
         ' This guards against re-entry while the scan type and mode are being changed below.
         If blnScanChkBusy Then Exit Sub
         blnScanChkBusy = True

@@ -695,6 +695,8 @@ AddDigit:
         Dim stHz As String
         Dim stMode As String
 
+        ' With no frequency there is nothing to tune; InitializeRadio then sends the list's first entry.
+        If Trim(freq) = "" Then Exit Sub
         FormatFreq(freq)
         stHz = freq
         UnformatFreq(stHz)

@@ -873,31 +873,31 @@ GetNextLogEntry:
     ''' <summary>
     ''' AGC J45, noise blanker J46, attenuator J47, DSP J81 and auto notch J83: 01 on, 00 off.
     ''' </summary>
-    Private Sub chkAGC_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkAGC.CheckStateChanged
+    Private Sub chkAGC_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkAGC.CheckedChanged
 
         TxPCRMsg("J45" & PCRHex(Math.Abs(CInt(chkAGC.Checked))))
 
     End Sub
 
-    Private Sub chkNB_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkNB.CheckStateChanged
+    Private Sub chkNB_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkNB.CheckedChanged
 
         TxPCRMsg("J46" & PCRHex(Math.Abs(CInt(chkNB.Checked))))
 
     End Sub
 
-    Private Sub chkATT_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkATT.CheckStateChanged
+    Private Sub chkATT_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkATT.CheckedChanged
 
         TxPCRMsg("J47" & PCRHex(Math.Abs(CInt(chkATT.Checked))))
 
     End Sub
 
-    Private Sub chkDSPOn_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDSPOn.CheckStateChanged
+    Private Sub chkDSPOn_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDSPOn.CheckedChanged
 
         TxPCRMsg("J81" & PCRHex(Math.Abs(CInt(chkDSPOn.Checked))))
 
     End Sub
 
-    Private Sub chkDSPNotch_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDSPNotch.CheckStateChanged
+    Private Sub chkDSPNotch_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDSPNotch.CheckedChanged
 
         TxPCRMsg("J83" & PCRHex(Math.Abs(CInt(chkDSPNotch.Checked))))
 
@@ -906,7 +906,7 @@ GetNextLogEntry:
     ''' <summary>
     ''' DTMF digits are read into txtDTMF while checked, starting from an empty box.
     ''' </summary>
-    Private Sub chkDTMF_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDTMF.CheckStateChanged
+    Private Sub chkDTMF_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDTMF.CheckedChanged
 
         If chkDTMF.Checked Then txtDTMF.Text = ""
         inDTMFTimer = 0

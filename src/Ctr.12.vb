@@ -849,7 +849,7 @@ Partial Public Class CTR
 
 #Region "OnLine Cntrls"
 
-    Private Sub chkOnLine_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkOnLine.CheckStateChanged
+    Private Sub chkOnLine_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkOnLine.CheckedChanged
         Select Case chkOnLine.Checked
             Case False
                 ' Scanning is stopped before the scope is reset and the port or TCP/IP connection
@@ -912,7 +912,7 @@ Partial Public Class CTR
 
     End Sub
 
-    Private Sub chkBandSpread_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkBandSpread.CheckStateChanged
+    Private Sub chkBandSpread_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkBandSpread.CheckedChanged
         Dim stFreq As String
 
         stFreq = txtFreq.Text
