@@ -519,7 +519,7 @@ Partial Public Class CTR
         Me.tmrDelay.Interval = 100
         Me.tmrHouseKeeping.Interval = 500
         Me.tmrHouseKeeping.Enabled = True
-        Me.tmrSocRadio.Interval = 100
+        Me.tmrSocRadio.Interval = 25
         Me.tmrSocDX.Interval = 500
         With Me.ImageList2
             .ColorDepth = ColorDepth.Depth24Bit
@@ -597,25 +597,25 @@ Partial Public Class CTR
         End With
         Me.vscBand.Bounds = New Rectangle(73, 76, 14, 21)
         With Me.cboMode
-            .Bounds = New Rectangle(90, 76, 58, 21)
+            .Bounds = New Rectangle(2, 120, 70, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Items.AddRange(New Object() {"LSB", "USB", "AM", "CW", "FM", "FMw"})
             .Enabled = False
         End With
         With Me.chkUseCBOMode
-            .Bounds = New Rectangle(152, 76, 80, 20)
+            .Bounds = New Rectangle(74, 120, 76, 20)
             .Text = "Use Mode"
         End With
         Me.hscCoarse.Bounds = New Rectangle(2, 100, 210, 17)
         Me.chkBandSpread.Bounds = New Rectangle(216, 99, 16, 18)
         With Me.cboSliderRes
-            .Bounds = New Rectangle(2, 120, 72, 21)
+            .Bounds = New Rectangle(152, 120, 80, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Items.AddRange(New Object() {"10 Hz", "100 Hz", "1 kHz", "2 kHz", "5 kHz", "6.25 kHz", "8.33 kHz", "9 kHz", "10 kHz", "12.5 kHz", "15 kHz", _
                 "20 kHz", "25 kHz", "30 kHz", "50 kHz", "100 kHz", "200 kHz", "500 kHz", "1 MHz"})
         End With
         With Me.cboHistory
-            .Bounds = New Rectangle(76, 120, 156, 21)
+            .Bounds = New Rectangle(90, 76, 142, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Visible = False
         End With

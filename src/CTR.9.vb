@@ -804,6 +804,8 @@ AddDigit:
             dtOnLine = DateTime.UtcNow
             InitializeRadio()
         Else
+            If dtOnLine > Date.MinValue Then tsOnLine = tsOnLine.Add(DateTime.UtcNow.Subtract(dtOnLine))
+            dtOnLine = Date.MinValue
             stDefaultNote = "Off-line"
             lblNotes.Text = stDefaultNote
             lblSMtr.Text = ""
@@ -813,9 +815,11 @@ AddDigit:
     End Sub
 
     ''' <summary>
-    ''' When the radio went on-line; an unregistered copy stays on-line 5 minutes.
+    ''' When the radio went on-line, and the time on-line before; an unregistered copy has 5
+    ''' minutes of connection time.
     ''' </summary>
     Private dtOnLine As Date
+    Private tsOnLine As TimeSpan
 
     ''' <summary>
     ''' Each tick: the demo's connection time, the history and DTMF timers, a frequency waiting in
@@ -831,7 +835,7 @@ AddDigit:
         If boBusy Then Exit Sub
         boBusy = True
 
-        If chkOnLine.Checked And Trim(regKey) = "" And DateTime.UtcNow.Subtract(dtOnLine).TotalMinutes >= 5 Then
+        If dtOnLine > Date.MinValue And Trim(regKey) = "" And tsOnLine.Add(DateTime.UtcNow.Subtract(dtOnLine)).TotalMinutes >= 5 Then
             DisablePolling()
             MsgBox("This program is not registered." & vbCr & _
                    "It is limited to 5 minutes of connection time." & vbCr & vbCr & _

@@ -168,11 +168,11 @@ Public Class Port
         If write_serial(OpenFd(), bytes, 0, bytes.Length, -1) = -1 Then Throw Failure("Cannot write to")
     End Sub
 
-    ''' <summary>Discards what the driver holds for input (rx) and output (tx); throws when not open.</summary>
+    ''' <summary>Discards what the driver holds for input; throws when not open. Write returns only
+    ''' when its bytes are sent, so there is no output left to discard.</summary>
     Public Sub Purge(ByVal rx As Boolean, ByVal tx As Boolean)
         Dim f As Integer = OpenFd()
         If rx Then discard_buffer(f, True)
-        If tx Then discard_buffer(f, False)
     End Sub
 
     Public Sub Dispose()
