@@ -649,12 +649,7 @@ AddDigit:
     ''' nothing is waited for. With no port or socket open, or another radio, nothing is sent.
     ''' </summary>
     Private Sub TxPCRMsg(ByVal msg As String)
-        If cboModel.Text <> "PCR1000" Then Exit Sub
-        If boComMode Then
-            If socRadio Is Nothing OrElse Not socRadio.Connected Then Exit Sub
-        ElseIf Not SerialPort.Enabled Then
-            Exit Sub
-        End If
+        If cboModel.Text <> "PCR1000" Or Not RadioLinkOpen() Then Exit Sub
 
         DisablePolling()
         stEndTrigger = vbLf
@@ -678,6 +673,14 @@ AddDigit:
         End Try
         Wait4Rx()
     End Sub
+
+    ''' <summary>
+    ''' True while the serial port, or in host mode the socket, is open.
+    ''' </summary>
+    Private Function RadioLinkOpen() As Boolean
+        If boComMode Then Return socRadio IsNot Nothing AndAlso socRadio.Connected
+        Return SerialPort.Enabled
+    End Function
 
     ''' <summary>
     ''' Two hex digits, the form of every PCR1000 level and tone value.

@@ -715,8 +715,9 @@ Partial Public Class CTR
 #End Region
 
     ''' <summary>
-    ''' A band picked by the user tunes that band's last frequency on the active VFO; in beacon mode
-    ''' it tunes that band's beacon instead. Changes made by the code (ValueMember set) are ignored.
+    ''' A band picked by the user tunes that band's last frequency on the active VFO once the radio
+    ''' link is open; in beacon mode it tunes that band's beacon instead. Changes made by the code
+    ''' (ValueMember set) are ignored.
     ''' </summary>
     Private Sub cboBand_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboBand.SelectedIndexChanged
         Dim stFreq As String
@@ -724,7 +725,7 @@ Partial Public Class CTR
         If cboBand.ValueMember <> "" Or cboBand.SelectedIndex < 0 Then Exit Sub
         If btnCtrlScan.Text = "BECN" Then
             SetScanMode(True)
-        ElseIf chkOnLine.Checked Then
+        ElseIf chkOnLine.Checked And RadioLinkOpen() Then
             If btnVFO.Text = "VFO-B" Then
                 stFreq = Convert.ToString(vfoFreqB(cboBand.SelectedIndex))
             Else
