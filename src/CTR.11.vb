@@ -256,7 +256,9 @@ InLineProblem:
             e.Cancel = True
         Else
             CloseProgram()
-            Application.Exit()
+            ' A Cancel at a save prompt keeps the form open with its edits.
+            e.Cancel = Not IsDisposed
+            If Not e.Cancel Then Application.Exit()
         End If
     End Sub
 
@@ -266,6 +268,8 @@ InLineProblem:
         ' Save prompts come before the port and socket are released. A Cancel on the list prompt
         ' returns at once, so the log prompt is skipped.
         ChkFilesModified(fail)
+        ' A Cancel keeps the program running with its edits.
+        If fail Then Exit Sub
         SaveIniFile()
         ' Each release has its own Try so a failure in one does not skip the others.
         Try

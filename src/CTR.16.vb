@@ -420,14 +420,14 @@ Send2TxrEnd:
         '******************************************************************************************************
         '
         Select Case UCase(txtEditReturn.Text)
-            ' For ADD and SAVE the current row is deleted on cancel. For EDIT the row stays as it
-            ' was.
+            ' For ADD and SAVE the new entry, always the last row, is deleted on cancel, even after
+            ' the header list moved to another entry. For EDIT the row stays as it was.
             Case "ADD"
-                Call freqList.Rows(grdList.CurrentRowIndex).Delete()
+                Call freqList.Rows(freqList.Rows.Count - 1).Delete()
                 grdList.CurrentRowIndex = freqList.Rows.Count - 1
             Case "SAVE"
                 tabCtrl.SelectedTab = tabControl
-                Call freqList.Rows(grdList.CurrentRowIndex).Delete()
+                Call freqList.Rows(freqList.Rows.Count - 1).Delete()
                 grdList.CurrentRowIndex = freqList.Rows.Count - 1
             Case "EDIT"
                 tabCtrl.SelectedTab = tabControl

@@ -310,7 +310,7 @@ Partial Public Class CTR
 		With grdList
 			.Item(0, 0) = "1"
 			.Item(0, 1) = "WWV-5"
-			.Item(0, 2) = "  5.000.000"
+			.Item(0, 2) = "   5.000.000"
 			.Item(0, 3) = "AM"
 			.Item(0, 4) = ""
 			.Item(0, 5) = ""

@@ -414,7 +414,8 @@ BuffErr:
             Exit Sub
         End If
         CloseProgram()
-
+        ' The form is still open after a Cancel at a save prompt.
+        If Not IsDisposed Then Exit Sub
         Application.Exit()
     End Sub
 

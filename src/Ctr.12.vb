@@ -779,7 +779,10 @@ Partial Public Class CTR
     ''' A new filter is sent with the frequency.
     ''' </summary>
     Private Sub cboFilter_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboFilter.SelectedIndexChanged
-        If cboBand.ValueMember = "" And chkOnLine.Checked And txtFreq.Text <> "" Then TxFreq(txtFreq.Text)
+        If cboBand.ValueMember = "" And chkOnLine.Checked And txtFreq.Text <> "" Then
+            ' A frequency still waiting in txtFreqScroll, as after a history pick, is the one sent.
+            If txtFreqScroll.Visible Then TxFreq(txtFreqScroll.Text) Else TxFreq(txtFreq.Text)
+        End If
     End Sub
 
     Private Sub cboSliderRes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboSliderRes.SelectedIndexChanged
