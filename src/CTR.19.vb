@@ -585,6 +585,8 @@ BuffErr:
         If boTrap = True Then Exit Sub
         UpdateGrdLog()
         pnlEditLog.Visible = False
+        ' The edit is over, so the Control tab's Log button adds the next entry.
+        txtLogEditReturn.Text = ""
         DisableKeyPad()
         inpPanel.Enabled = False
     End Sub

@@ -654,7 +654,10 @@ Partial Public Class CTR
         End With
         Me.btnVFO.Bounds = New Rectangle(148, 168, 44, 21)
         Me.btnAB.Bounds = New Rectangle(194, 168, 38, 21)
-        Me.btnLock.Bounds = New Rectangle(10, 190, 40, 20)
+        With Me.btnLock
+            .Bounds = New Rectangle(10, 190, 41, 20)
+            .Font = fntSmall
+        End With
         With Me.btnBtnBar
             .Bounds = New Rectangle(52, 190, 34, 20)
             .Text = "Btn"

@@ -288,6 +288,7 @@ Partial Public Class CTR
         Catch
         End Try
         pnlEditLog.Visible = False
+        txtLogEditReturn.Text = ""
         DisableKeyPad()
         inpPanel.Enabled = False
 
