@@ -166,8 +166,10 @@ Public Module RadioTests
             Rcvr.chkUseCBOMode.Checked = True
             Rcvr.cboMode.SelectedIndex = 1
             Check(radio.Printed("RX K000140720050100"), "USB with the 2.8k filter")
+            Tune("7.02")
+            Check(radio.Printed("RX K000070200000100"), "Use Mode keeps USB over the band plan's CW")
             Rcvr.cboFilter.SelectedIndex = 1
-            Check(radio.Printed("RX K000140720050101"), "the 6k filter resends the frequency")
+            Check(radio.Printed("RX K000070200000101"), "the 6k filter resends the frequency")
             Rcvr.cboMode.SelectedIndex = 4
             Rcvr.cboToneType.SelectedIndex = 1
             Rcvr.cboTone.SelectedIndex = 10
