@@ -603,13 +603,13 @@ Partial Public Class CTR
             .Enabled = False
         End With
         With Me.chkUseCBOMode
-            .Bounds = New Rectangle(74, 120, 76, 20)
+            .Bounds = New Rectangle(74, 120, 86, 20)
             .Text = "Use Mode"
         End With
         Me.hscCoarse.Bounds = New Rectangle(2, 100, 210, 17)
         Me.chkBandSpread.Bounds = New Rectangle(216, 99, 16, 18)
         With Me.cboSliderRes
-            .Bounds = New Rectangle(152, 120, 80, 21)
+            .Bounds = New Rectangle(162, 120, 70, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Items.AddRange(New Object() {"10 Hz", "100 Hz", "1 kHz", "2 kHz", "5 kHz", "6.25 kHz", "8.33 kHz", "9 kHz", "10 kHz", "12.5 kHz", "15 kHz", _
                 "20 kHz", "25 kHz", "30 kHz", "50 kHz", "100 kHz", "200 kHz", "500 kHz", "1 MHz"})
