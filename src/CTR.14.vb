@@ -169,7 +169,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
 #End Region
 #Region " DX Clstr Adrs "
                             Case 17 'DX Clstr Adrs
-                                If inputLine.Length > 0 Then
+                                If Trim(inputLine).Length > 0 Then
                                     cboDXClstrAdrs.Items.Clear()
                                     If InStr(inputLine, ".") > 0 Then 'if list of items, read contents to separate names
                                         stTemp = ""
@@ -208,7 +208,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
 #End Region
 #Region " DX Clstr TxData "
                             Case 19 'DX Clstr TxData
-                                If inputLine.Length > 0 Then
+                                If Trim(inputLine).Length > 0 Then
                                     cboDXClstrTxData.Items.Clear()
                                     ' Items are "^"-terminated, so "a^b^" yields two entries. Text
                                     ' after the last "^" is not added.

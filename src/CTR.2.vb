@@ -1125,11 +1125,11 @@ Partial Public Class CTR
         Me.tabDX.Controls.AddRange(New Control() {Me.pnlCallLookUp, Me.pnlDXFilter, Me.cboDXClstrAdrs, Me.btnDXClstrConn, Me.txtDXClstrTxData, Me.cboDXClstrTxData, _
             Me.btnDXClstrTx, Me.btnDXClstrClr, Me.chkDXClstrScan4DX, Me.btnDXLookupCall, Me.btnDXFilter, Me.lstLog})
         With Me.cboDXClstrAdrs
-            .Bounds = New Rectangle(0, 0, 164, 21)
+            .Bounds = New Rectangle(0, 0, 150, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .ContextMenu = Me.mnuDXClstrAdrs
         End With
-        Me.btnDXClstrConn.Bounds = New Rectangle(166, 0, 66, 21)
+        Me.btnDXClstrConn.Bounds = New Rectangle(152, 0, 80, 21)
         Me.txtDXClstrTxData.Bounds = New Rectangle(0, 24, 150, 20)
         With Me.cboDXClstrTxData
             .Bounds = New Rectangle(152, 24, 22, 21)
@@ -1194,12 +1194,15 @@ Partial Public Class CTR
             .Text = "OK"
         End With
         With Me.pnlCallLookUp
-            .Bounds = New Rectangle(0, 0, 240, 70)
+            .Bounds = New Rectangle(0, 0, 240, 80)
             .BackColor = Color.LightYellow
             .Visible = False
             .Controls.AddRange(New Control() {Me.btnCallLookupExit, Me.lblCallName})
         End With
-        Me.lblCallName.Bounds = New Rectangle(0, 0, 212, 70)
+        With Me.lblCallName
+            .Bounds = New Rectangle(0, 0, 212, 80)
+            .Font = fntSmall
+        End With
         With Me.btnCallLookupExit
             .Bounds = New Rectangle(215, 0, 25, 20)
             .Text = "X"

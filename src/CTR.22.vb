@@ -175,7 +175,7 @@ ExitSub:
             socDX.Send(ByteSourceText, ByteSourceText.Length, 0)
             socDX.Send(bytEOM, bytEOM.Length, 0)
             lstLog.Items.Add("Tx: " & txt)
-            Call Save2DXLog(GoodLine, True)
+            Call Save2DXLog("Tx: " & txt, True)
             Application.DoEvents()
         End If
 
@@ -446,6 +446,8 @@ SkipScan:
         If inTxt.Length > 0 Then
             cboDXClstrTxData.Items.Item(dupIdx) = inTxt
             cboDXClstrTxData.SelectedIndex = dupIdx
+            ' The index is unchanged, so the Tx box is given the new text here.
+            txtDXClstrTxData.Text = inTxt
         End If
         inpPanel.Enabled = False
     End Sub
@@ -453,7 +455,11 @@ SkipScan:
         Dim selIdx As Integer = cboDXClstrTxData.SelectedIndex
         If selIdx > -1 Then
             If MsgBox("Delete " + cboDXClstrTxData.Text + "?", MsgBoxStyle.YesNo, "Delete Tx Data Entry") = MsgBoxResult.Yes Then
+                ' Removing the chosen entry leaves none chosen, which the SelectedIndexChanged
+                ' handler cannot read, so it is not called meanwhile.
+                RemoveHandler cboDXClstrTxData.SelectedIndexChanged, AddressOf cboDXClstrTxData_SelectedIndexChanged
                 cboDXClstrTxData.Items.RemoveAt(selIdx)
+                AddHandler cboDXClstrTxData.SelectedIndexChanged, AddressOf cboDXClstrTxData_SelectedIndexChanged
                 If selIdx <= cboDXClstrTxData.Items.Count - 1 Then
                     cboDXClstrTxData.SelectedIndex = selIdx
                 ElseIf cboDXClstrTxData.Items.Count > 0 Then
