@@ -890,7 +890,8 @@ AddDigit:
             End Select
         End If
         ' A frequency picked from the history or a DX spot waits in txtFreqScroll until sent here.
-        If chkOnLine.Checked And txtFreqScroll.Visible And txtFreqScroll.Text <> txtFreq.Text Then
+        ' Off the Control tab the box reads as hidden, so there its different text tells.
+        If chkOnLine.Checked And txtFreqScroll.Text <> txtFreq.Text And txtFreqScroll.Text <> "" And (txtFreqScroll.Visible Or tabCtrl.SelectedTab IsNot tabControl) Then
             SelectBand(txtFreqScroll.Text)
             TxFreq(txtFreqScroll.Text)
         End If
