@@ -235,15 +235,15 @@ Partial Public Class CTR
 
     Private Sub ChkCBOHistory(ByVal freq As String)
         Dim stOldHistory(18) As String
-        ' Announcing only happens when the frequency differs from the previous call. c is updated
-        ' even when announcing is off.
-        If Not freq = c And mnuAutoAnnounce.Checked Then
+        ' Announcing only happens when the frequency or mode differs from the previous call. c is
+        ' updated even when announcing is off.
+        If Not freq & cboMode.Text = c And mnuAutoAnnounce.Checked Then
 
             ChkBandPlan(freq)
             PlayFreqMode()
 
         End If
-        c = freq
+        c = freq & cboMode.Text
 
         Dim inCntr1 As Integer
         For inCntr1 = 0 To cboHistory.Items.Count - 1

@@ -9,7 +9,27 @@
 #include <string.h>
 #include <stdlib.h>
 #include <time.h>
+#include <stdarg.h>
 #include <sys/stat.h>
+
+/* Prints a line to stdout and, when the environment variable COREDLL_LOG names a file, appends
+ * it there too (so a test can read back what was played, set and registered). */
+static void report(const char *fmt, ...)
+{
+    va_list ap;
+    const char *log = getenv("COREDLL_LOG");
+    FILE *f;
+    va_start(ap, fmt);
+    vprintf(fmt, ap);
+    va_end(ap);
+    fflush(stdout);
+    if (log != NULL && *log != '\0' && (f = fopen(log, "a")) != NULL) {
+        va_start(ap, fmt);
+        vfprintf(f, fmt, ap);
+        va_end(ap);
+        fclose(f);
+    }
+}
 
 /* Windows SYSTEMTIME: eight 16-bit fields, always UTC here. */
 typedef struct {
@@ -58,8 +78,11 @@ int SetSystemTime(const SYSTEMTIME *st)
     if (st == NULL) return 0;
     if (st->wYear < 1601 || st->wYear > 30827 || st->wMonth < 1 || st->wMonth > 12 ||
         st->wDay < 1 || st->wDay > days_in_month(st->wYear, st->wMonth) ||
-        st->wHour > 23 || st->wMinute > 59 || st->wSecond > 59 || st->wMilliseconds > 999)
+        st->wHour > 23 || st->wMinute > 59 || st->wSecond > 59 || st->wMilliseconds > 999) {
+        report("SetSystemTime %04d-%02d-%02d %02d:%02d:%02d (refused)\n", st->wYear, st->wMonth,
+               st->wDay, st->wHour, st->wMinute, st->wSecond);
         return 0;
+    }
     memset(&tm, 0, sizeof tm);
     tm.tm_year = st->wYear - 1900;
     tm.tm_mon = st->wMonth - 1;
@@ -69,9 +92,8 @@ int SetSystemTime(const SYSTEMTIME *st)
     tm.tm_sec = st->wSecond;
     target = (int64_t)timegm(&tm) * 1000 + st->wMilliseconds;
     clock_offset_ms = target - real_utc_ms();
-    printf("SetSystemTime %04d-%02d-%02d %02d:%02d:%02d UTC\n", st->wYear, st->wMonth, st->wDay,
+    report("SetSystemTime %04d-%02d-%02d %02d:%02d:%02d UTC\n", st->wYear, st->wMonth, st->wDay,
            st->wHour, st->wMinute, st->wSecond);
-    fflush(stdout);
     return 1;
 }
 
@@ -90,12 +112,10 @@ int PlaySound(const char *file, void *hmod, unsigned flags)
     for (i = 0; path[i] != '\0'; i++)
         if (path[i] == '\\') path[i] = '/';
     if (stat(path, &sb) == 0 && S_ISREG(sb.st_mode)) {
-        printf("PlaySound %s\n", path);
-        fflush(stdout);
+        report("PlaySound %s\n", path);
         return 1;
     }
-    printf("PlaySound %s (missing)\n", path);
-    fflush(stdout);
+    report("PlaySound %s (missing)\n", path);
     return 0;
 }
 
@@ -127,8 +147,7 @@ int RegisterHotKey(void *hwnd, int id, unsigned modifiers, unsigned vk)
         if (slot == -1 && !hotkeys[i].used) slot = i;
     }
     if (find_hotkey(hwnd, id) >= 0 || slot < 0) {
-        printf("RegisterHotKey id=%d vk=%u mod=%u (refused)\n", id, vk, modifiers);
-        fflush(stdout);
+        report("RegisterHotKey id=%d vk=%u mod=%u (refused)\n", id, vk, modifiers);
         return 0;
     }
     hotkeys[slot].used = 1;
@@ -136,8 +155,7 @@ int RegisterHotKey(void *hwnd, int id, unsigned modifiers, unsigned vk)
     hotkeys[slot].id = id;
     hotkeys[slot].modifiers = modifiers;
     hotkeys[slot].vk = vk;
-    printf("RegisterHotKey id=%d vk=%u mod=%u\n", id, vk, modifiers);
-    fflush(stdout);
+    report("RegisterHotKey id=%d vk=%u mod=%u\n", id, vk, modifiers);
     return 1;
 }
 
@@ -145,8 +163,7 @@ int RegisterHotKey(void *hwnd, int id, unsigned modifiers, unsigned vk)
 int UnregisterHotKey(void *hwnd, int id)
 {
     int i = find_hotkey(hwnd, id);
-    printf("UnregisterHotKey id=%d%s\n", id, i < 0 ? " (not registered)" : "");
-    fflush(stdout);
+    report("UnregisterHotKey id=%d%s\n", id, i < 0 ? " (not registered)" : "");
     if (i < 0) return 0;
     hotkeys[i].used = 0;
     return 1;
@@ -156,8 +173,7 @@ int UnregisterHotKey(void *hwnd, int id)
  * reports and succeeds. */
 int UnregisterFunc1(unsigned modifiers, int id)
 {
-    printf("UnregisterFunc1 id=%d mod=%u\n", id, modifiers);
-    fflush(stdout);
+    report("UnregisterFunc1 id=%d mod=%u\n", id, modifiers);
     return 1;
 }
 
