@@ -562,98 +562,98 @@ Partial Public Class CTR
                 Me.btnCtrlEdit, Me.btnCtrlSave, Me.btnCtrlLog, Me.cboModel, Me.cboRadio, Me.lblNotes})
         End With
         With Me.lblName
-            .Bounds = New Rectangle(2, 2, 150, 16)
-            .Font = fntBold
+            .Bounds = New Rectangle(2, 2, 110, 16)
+            .Font = New Font("Tahoma", 8.0!)
         End With
-        Me.lblMem.Bounds = New Rectangle(154, 2, 76, 16)
-        Me.lblSMtr.Bounds = New Rectangle(2, 22, 44, 16)
+        Me.lblMem.Bounds = New Rectangle(192, 2, 40, 16)
+        Me.lblSMtr.Bounds = New Rectangle(2, 20, 44, 16)
         With Me.prgSMtr
-            .Bounds = New Rectangle(48, 24, 128, 12)
+            .Bounds = New Rectangle(48, 22, 128, 12)
             .Maximum = 15
         End With
-        Me.lblCenter.Bounds = New Rectangle(180, 22, 50, 16)
+        Me.lblCenter.Bounds = New Rectangle(180, 20, 50, 16)
         With Me.txtFreq
-            .Bounds = New Rectangle(2, 42, 136, 28)
+            .Bounds = New Rectangle(2, 36, 136, 26)
             .Font = fntBig
         End With
         With Me.txtFreqScroll
-            .Bounds = New Rectangle(2, 42, 136, 28)
+            .Bounds = New Rectangle(2, 36, 136, 26)
             .Font = fntBig
         End With
         ' The six digit spinners, 1 MHz down to 10 Hz, beside the frequency.
-        Me.vsc1m.Bounds = New Rectangle(140, 42, 14, 28)
-        Me.vsc100k.Bounds = New Rectangle(155, 42, 14, 28)
-        Me.vsc10k.Bounds = New Rectangle(170, 42, 14, 28)
-        Me.vsc1000.Bounds = New Rectangle(185, 42, 14, 28)
-        Me.vsc100.Bounds = New Rectangle(200, 42, 14, 28)
-        Me.vsc10.Bounds = New Rectangle(215, 42, 14, 28)
+        Me.vsc1m.Bounds = New Rectangle(140, 36, 14, 26)
+        Me.vsc100k.Bounds = New Rectangle(155, 36, 14, 26)
+        Me.vsc10k.Bounds = New Rectangle(170, 36, 14, 26)
+        Me.vsc1000.Bounds = New Rectangle(185, 36, 14, 26)
+        Me.vsc100.Bounds = New Rectangle(200, 36, 14, 26)
+        Me.vsc10.Bounds = New Rectangle(215, 36, 14, 26)
         ' The spin bars have three positions, -1, 0 and 1, so one page is one step.
         For Each vsc As VScrollBar In New VScrollBar() {Me.vsc1m, Me.vsc100k, Me.vsc10k, Me.vsc1000, Me.vsc100, Me.vsc10, Me.vscBand, Me.vscMem}
             vsc.LargeChange = 1
         Next
         With Me.cboBand
-            .Bounds = New Rectangle(2, 76, 70, 21)
+            .Bounds = New Rectangle(2, 64, 70, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
         End With
-        Me.vscBand.Bounds = New Rectangle(73, 76, 14, 21)
+        Me.vscBand.Bounds = New Rectangle(73, 64, 14, 21)
         With Me.cboMode
-            .Bounds = New Rectangle(2, 120, 70, 21)
+            .Bounds = New Rectangle(2, 104, 70, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Items.AddRange(New Object() {"LSB", "USB", "AM", "CW", "FM", "FMw"})
             .Enabled = False
         End With
         With Me.chkUseCBOMode
-            .Bounds = New Rectangle(74, 120, 86, 20)
+            .Bounds = New Rectangle(74, 104, 86, 20)
             .Text = "Use Mode"
         End With
-        Me.hscCoarse.Bounds = New Rectangle(2, 100, 210, 17)
-        Me.chkBandSpread.Bounds = New Rectangle(216, 99, 16, 18)
+        Me.hscCoarse.Bounds = New Rectangle(2, 86, 210, 17)
+        Me.chkBandSpread.Bounds = New Rectangle(216, 85, 16, 18)
         With Me.cboSliderRes
-            .Bounds = New Rectangle(162, 120, 70, 21)
+            .Bounds = New Rectangle(162, 104, 70, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Items.AddRange(New Object() {"10 Hz", "100 Hz", "1 kHz", "2 kHz", "5 kHz", "6.25 kHz", "8.33 kHz", "9 kHz", "10 kHz", "12.5 kHz", "15 kHz", _
                 "20 kHz", "25 kHz", "30 kHz", "50 kHz", "100 kHz", "200 kHz", "500 kHz", "1 MHz"})
         End With
         With Me.cboHistory
-            .Bounds = New Rectangle(90, 76, 142, 21)
+            .Bounds = New Rectangle(90, 64, 142, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Visible = False
         End With
         With Me.cboScanType
-            .Bounds = New Rectangle(2, 144, 82, 21)
+            .Bounds = New Rectangle(2, 126, 82, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Items.AddRange(New Object() {"Band", "Range", "Range Edit", "History", "List", "Priority", "DX Clstr", "Beacon", "Scope", "Seek"})
         End With
         With Me.btnCtrlScan
-            .Bounds = New Rectangle(86, 144, 44, 21)
+            .Bounds = New Rectangle(86, 126, 44, 21)
             .Text = "Scan"
         End With
-        Me.vscMem.Bounds = New Rectangle(132, 144, 14, 21)
+        Me.vscMem.Bounds = New Rectangle(132, 126, 14, 21)
         With Me.btnPlayWav
-            .Bounds = New Rectangle(148, 144, 40, 21)
+            .Bounds = New Rectangle(148, 126, 40, 21)
             .Text = "Play"
         End With
         With Me.cboFilter
-            .Bounds = New Rectangle(190, 144, 42, 21)
+            .Bounds = New Rectangle(190, 126, 42, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Items.AddRange(New Object() {"2.8", "6", "15", "50", "230"})
         End With
         With Me.cboToneType
-            .Bounds = New Rectangle(2, 168, 82, 21)
+            .Bounds = New Rectangle(2, 148, 82, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
         End With
-        Me.pnlPCRSettings.Bounds = New Rectangle(2, 168, 82, 21)
+        Me.pnlPCRSettings.Bounds = New Rectangle(2, 148, 82, 21)
         With Me.cboTone
-            .Bounds = New Rectangle(86, 168, 60, 21)
+            .Bounds = New Rectangle(86, 148, 60, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
         End With
         With Me.cboDCS
-            .Bounds = New Rectangle(86, 168, 60, 21)
+            .Bounds = New Rectangle(86, 148, 60, 21)
             .DropDownStyle = ComboBoxStyle.DropDownList
             .Items.AddRange(dcsCodes)
         End With
-        Me.btnVFO.Bounds = New Rectangle(148, 168, 44, 21)
-        Me.btnAB.Bounds = New Rectangle(194, 168, 38, 21)
+        Me.btnVFO.Bounds = New Rectangle(148, 148, 44, 21)
+        Me.btnAB.Bounds = New Rectangle(194, 148, 38, 21)
         With Me.btnLock
             .Bounds = New Rectangle(10, 190, 41, 20)
             .Font = fntSmall
@@ -663,15 +663,15 @@ Partial Public Class CTR
             .Text = "Btn"
         End With
         With Me.btnCtrlSave
-            .Bounds = New Rectangle(88, 190, 36, 20)
+            .Bounds = New Rectangle(114, 0, 38, 20)
             .Text = "Save"
         End With
         With Me.btnCtrlEdit
-            .Bounds = New Rectangle(88, 190, 36, 20)
+            .Bounds = New Rectangle(114, 0, 38, 20)
             .Text = "Edit"
         End With
         With Me.btnCtrlLog
-            .Bounds = New Rectangle(126, 190, 34, 20)
+            .Bounds = New Rectangle(154, 0, 36, 20)
             .Text = "Log"
         End With
         With Me.cboModel
@@ -692,7 +692,7 @@ Partial Public Class CTR
         'pnlScanRange: shown over the frequency by the Range Edit scan type
         '
         With Me.pnlScanRange
-            .Bounds = New Rectangle(2, 42, 228, 112)
+            .Bounds = New Rectangle(2, 36, 228, 112)
             .BorderStyle = BorderStyle.FixedSingle
             .BackColor = Color.LightYellow
             .Visible = False
@@ -728,16 +728,16 @@ Partial Public Class CTR
         'pnlScope: the band scope, shown while scanning with type Scope or Seek
         '
         With Me.pnlScope
-            .Bounds = New Rectangle(0, 166, 233, 82)
+            .Bounds = New Rectangle(0, 170, 233, 78)
             .Visible = False
             .Controls.AddRange(New Control() {Me.picScope, Me.vscScopeSens, Me.btnScopeHold})
         End With
         With Me.picScope
-            .Bounds = New Rectangle(0, 0, 204, 82)
+            .Bounds = New Rectangle(0, 0, 204, 78)
             .BackColor = Color.Black
         End With
         With Me.vscScopeSens
-            .Bounds = New Rectangle(208, 24, 16, 58)
+            .Bounds = New Rectangle(208, 24, 16, 54)
             .LargeChange = 1
         End With
         Me.btnScopeHold.Bounds = New Rectangle(206, 0, 26, 22)
@@ -1316,7 +1316,7 @@ Partial Public Class CTR
             .Text = "Exit"
         End With
         With Me.pnlBlueProgress
-            .Bounds = New Rectangle(2, 45, 228, 40)
+            .Bounds = New Rectangle(2, 39, 228, 40)
             .BorderStyle = BorderStyle.FixedSingle
             .BackColor = Color.LightYellow
             .Visible = False
