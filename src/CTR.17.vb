@@ -731,8 +731,9 @@ Partial Public Class CTR
 
     End Sub
     ''' <summary>
-    ''' Draws the 256 scope bins across picScope, the tuned frequency in the middle. The bottom of
-    ''' vscScopeSens (8) shows the full 0-255 range; each step up doubles the gain.
+    ''' Draws the 256 scope bins across picScope, the tuned frequency in the middle; a column
+    ''' narrower than its bins shows their highest. The bottom of vscScopeSens (8) shows the full
+    ''' 0-255 range; each step up doubles the gain.
     ''' </summary>
     Private Sub picScope_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picScope.Paint
         Dim x, inBin, inHeight As Integer
@@ -741,8 +742,10 @@ Partial Public Class CTR
 
         With picScope
             For x = 0 To .Width - 1
-                inBin = (x * arPCRScope.Count) \ .Width
-                inHeight = Math.Min(.Height, (Convert.ToInt32(arPCRScope(inBin)) * .Height) \ inFull)
+                inHeight = 0
+                For inBin = (x * arPCRScope.Count) \ .Width To ((x + 1) * arPCRScope.Count - 1) \ .Width
+                    inHeight = Math.Max(inHeight, Math.Min(.Height, (Convert.ToInt32(arPCRScope(inBin)) * .Height) \ inFull))
+                Next
                 e.Graphics.DrawLine(scopePen, x, .Height, x, .Height - inHeight)
             Next
             e.Graphics.DrawLine(Pens.Red, .Width \ 2, 0, .Width \ 2, 6)

@@ -100,7 +100,8 @@ Partial Public Class CTR
 
         Try
             If socRadio.Available > 0 And socRadio.Connected = True Then
-                inResult = socRadio.Receive(b, socRadio.Available, SocketFlags.None)
+                ' One read takes at most what b holds; the rest waits for the next call.
+                inResult = socRadio.Receive(b, Math.Min(socRadio.Available, b.Length), SocketFlags.None)
                 If inResult > 0 And (inExpectedRx > 0 Or boStreaming = True) Then
                     Select Case cboRadio.SelectedIndex
                         Case inYaesu

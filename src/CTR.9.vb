@@ -399,11 +399,12 @@ AddDigit:
 
             Case "SCOPE"
                 Try
-                    ' Chars 4-5 give the starting bin and each sample is two hex characters from
-                    ' char 6. A 39-character record (with CR LF) gives (39-9)\2 = 15, so 16
-                    ' samples. An index outside arPCRScope is swallowed by the Catch.
+                    ' Chars 4-5 give the starting bin and each of the 16 samples is two hex
+                    ' characters from char 6; the record may end in one CR LF or, with the one the
+                    ' stream splitter adds, in two. An index outside arPCRScope is swallowed by the
+                    ' Catch.
                     n = CInt("&h" & Mid(stBuff, 4, 2))
-                    For m = 0 To ((stBuff.Length - 9) \ 2)
+                    For m = 0 To 15
                         inResult = CInt("&h" & Mid(stBuff, m * 2 + 6, 2))
                         ' In hold mode each bin keeps its peak.
                         If btnScopeHold.Text = "^" Then
@@ -426,7 +427,9 @@ AddDigit:
                             inScopeCntr = 8 - inPCRScopeSamples
                     End Select
 
-                    If (cboScanType.SelectedIndex = inScanSeek) And (inScanning < 0) Then
+                    ' A sweep is judged once every bin is in since the seek retuned (a bin not yet
+                    ' swept holds -1), so a sweep half in shows no false peak.
+                    If (cboScanType.SelectedIndex = inScanSeek) And (inScanning < 0) And Not arPCRScope.Contains(-1) Then
                         Dim deAverage As Single, deMost As Long, m3 As Integer
                         deAverage = 0
                         deMost = 0
@@ -478,8 +481,9 @@ AddDigit:
 
         End Select
 
-        ' Polling restarts after every decoded reply, whatever its type.
-        DisablePolling()
+        ' Polling restarts after every decoded reply, whatever its type; a streamed record leaves
+        ' the running timer alone, or records coming faster than a tick would keep it from firing.
+        If Not boStreaming Then DisablePolling()
         stRxType = ""
         EnableTmrPoll()
 
@@ -668,8 +672,11 @@ AddDigit:
         If mnuRadioDiagnostics.Checked Then Save2DXLog("Tx: " & msg, False)
 
         Try
+            ' In host mode the command goes straight to the socket, so one sent while a reply is
+            ' being read (a seek retuning from a scope record) still goes out.
             If boComMode Then
-                RadioSocTxRx(System.Text.Encoding.ASCII.GetBytes(msg & vbCrLf), True)
+                socRadio.Send(System.Text.Encoding.ASCII.GetBytes(msg & vbCrLf))
+                RadioSocTxRx(Nothing, False)
             Else
                 SerialPort.Write(msg & vbCrLf)
             End If
@@ -756,8 +763,9 @@ AddDigit:
         Dim stSpan As String = Convert.ToString(256L * inSliderRes).PadLeft(10, "0"c)
 
         If inScanning <> 0 And (cboScanType.SelectedIndex = inScanScope Or cboScanType.SelectedIndex = inScanSeek) Then
+            ' A bin not yet swept holds -1.
             For inCntr = 0 To arPCRScope.Count - 1
-                arPCRScope(inCntr) = 0
+                arPCRScope(inCntr) = -1
             Next
             With pnlScope
                 .Visible = True
@@ -774,7 +782,8 @@ AddDigit:
     End Sub
 
     ''' <summary>
-    ''' Retunes by offset times half the scope's span, so -1 and 1 are its edges.
+    ''' Retunes by offset times half the scope's span, so -1 and 1 are its edges; the bins wait
+    ''' (-1) for the new stretch's sweep.
     ''' </summary>
     Private Sub SetScopeFreq(ByVal offset As Single)
         Dim stHz As String = txtFreq.Text
@@ -786,6 +795,9 @@ AddDigit:
         lnHz = Convert.ToInt64(Math.Round(lnHz / inSliderRes)) * inSliderRes
         If lnHz < 10000 Then Exit Sub
         ProcessFreqChange(Convert.ToString(lnHz).PadLeft(7, "0"c))
+        For inCntr As Integer = 0 To arPCRScope.Count - 1
+            arPCRScope(inCntr) = -1
+        Next
     End Sub
 
     ''' <summary>
@@ -853,10 +865,12 @@ AddDigit:
         If inHistoryTimer >= inMaxHistoryTimer And Trim(txtFreq.Text) <> "" Then ChkCBOHistory(txtFreq.Text)
 
         If inScanning > 0 Then
-            ' A pause or hold runs out.
+            ' A pause or hold runs out, and the scan moves on in the same tick, before the signal
+            ' it paused on can pause it again.
             inScanning -= tmrPoll.Interval
             If inScanning <= 0 Then inScanning = -1
-        ElseIf inScanning = -1 Then
+        End If
+        If inScanning = -1 Then
             Select Case cboScanType.SelectedIndex
                 Case inScanBeacon
                     CalcBeaconPtr()
@@ -867,8 +881,9 @@ AddDigit:
                     UnformatFreq(stHz)
                     UnformatFreq(stStart)
                     UnformatFreq(stEnd)
-                    ' Past the end, or still on the start, the scan (re)starts at the start.
-                    If Val(stHz) <= Val(stStart) Or Val(stHz) >= Val(stEnd) Then
+                    ' Below the start, on or past the end, or on a start only shown when the scan
+                    ' began, the scan (re)starts at the start.
+                    If Val(stHz) < Val(stStart) Or Val(stHz) >= Val(stEnd) Or (Val(stHz) = Val(stStart) And inLastScanning = 0) Then
                         SelectBand(txtScanStart.Text)
                         ProcessFreqChange(txtScanStart.Text)
                     Else
@@ -879,11 +894,13 @@ AddDigit:
                 Case inScanHistory, inScanList, inScanListPriority
                     vscMem.Value = 1
                 Case inScanSeek
-                    SetScopeFreq(1)
+                    ' Seek moves on once a whole sweep of this stretch has come in.
+                    If Not arPCRScope.Contains(-1) Then SetScopeFreq(1)
             End Select
         End If
         ' A frequency picked from the history or a DX spot waits in txtFreqScroll until sent here.
-        If chkOnLine.Checked And txtFreqScroll.Visible And txtFreqScroll.Text <> txtFreq.Text Then
+        ' On another tab the box is hidden with its page, so there only the texts tell.
+        If chkOnLine.Checked And (txtFreqScroll.Visible Or tabCtrl.SelectedIndex <> 0) And txtFreqScroll.Text <> txtFreq.Text Then
             SelectBand(txtFreqScroll.Text)
             TxFreq(txtFreqScroll.Text)
         End If
