@@ -357,6 +357,8 @@ Public Module ScanTests
     Private Sub ScanToCarrier()
         Tune("14.2")
         Rcvr.cboSliderRes.SelectedIndex = 2
+        ' A report from the last frequency must not stop the new scan at once.
+        Check(WaitFor(Function() Rcvr.prgSMtr.Value = 0), "the S-meter did not settle off the signals")
         StartScan(0)
     End Sub
 
