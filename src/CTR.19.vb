@@ -151,6 +151,9 @@ Partial Public Class CTR
                                 stRxBuff = ""
                                 GoTo ChkRxType
                             Else
+                                ' A record held back from a stream that has ended is dropped, or
+                                ' the next stream would decode it as news.
+                                stBuffer = ""
                                 For inCount = 0 To inResult - 1
                                     stData = Chr(b(inCount))
                                     ' Non-streaming mode: a reply is kept only if its first two

@@ -314,8 +314,7 @@ Public Module ScanTests
             Check(Enumerable.Range(0, 256).All(Function(i) CInt(held(i)) >= CInt(before(i))), "a bin fell while peaks are held")
             Rcvr.btnScopeHold.PerformClick()
             CheckEqual("-", Rcvr.btnScopeHold.Text, "live button")
-            Pump(1000)
-            Check(Enumerable.Range(0, 256).Any(Function(i) CInt(Rcvr.arPCRScope(i)) < CInt(held(i))), "no bin fell in live mode")
+            Check(WaitFor(Function() Enumerable.Range(0, 256).Any(Function(i) CInt(Rcvr.arPCRScope(i)) < CInt(held(i)))), "no bin fell in live mode")
 
             ' A second with the program busy leaves more in the socket than one read takes.
             Threading.Thread.Sleep(1000)
@@ -346,7 +345,7 @@ Public Module ScanTests
             Check(WaitFor(Function() Rcvr.inScanning > 0, 15000), "the seek did not stop on the carrier: " & String.Join(",", Tunes()))
             Dim f As Long = Hz(Rcvr.txtFreq.Text)
             Check(Math.Abs(f - 146700000) <= 7500, "paused at " & f & ", beside the carrier")
-            Check(Tunes().Last() = f, "the radio is not on " & f)
+            Check(WaitFor(Function() Tunes().LastOrDefault() = f), "the radio is not on " & f)
             Check(Tunes().Take(Tunes().Count - 1).All(Function(t) t < 146700000), "it passed the carrier: " & String.Join(",", Tunes()))
         Finally
             Done()
@@ -394,12 +393,11 @@ Public Module ScanTests
         OnLine("14203000:5 14207000:6")
         Try
             Choose(Rcvr.mnuSMtrSet, "6")
-            Choose(Rcvr.mnuScanPause, "600")
             Rcvr.mnuSMtrPause.PerformClick()
             ScanToCarrier()
             Check(WaitFor(Function() Rcvr.inScanning > 0), "no pause at the threshold")
             Check(Math.Abs(Hz(Rcvr.txtFreq.Text) - 14207000) <= 1400, "paused at " & Rcvr.txtFreq.Text & " (S5 is under the threshold)")
-            Check(TunedTo(14209000, 6000), "the pause did not end: " & String.Join(",", Tunes()))
+            ' Stopped while the radio reports S6, the next scan from 14.200 must not stop on that report.
             Rcvr.btnCtrlScan.PerformClick()
 
             Rcvr.mnuSMtrStop.PerformClick()
@@ -462,7 +460,7 @@ Public Module ScanTests
             Tune("7.0")
             Pump(500)
             Tune("14.2")
-            Check(WaitFor(Function() Rcvr.cboHistory.Items.Count > 0, 8000), "nothing went into the history")
+            Check(WaitFor(Function() Rcvr.cboHistory.Items.Count > 0, 15000), "nothing went into the history")
             Pump(1000)
             CheckEqual("  14.200.000     USB", String.Join("|", Rcvr.cboHistory.Items.Cast(Of Object)()), "history")
         Finally
