@@ -60,7 +60,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                 mnuBaud.Enabled = True
                 boComMode = True
             Case "MNUSCANSPEED"
-                inpValue = Convert.ToInt32(NewFreq)
+                inpValue = Val(NewFreq)
                 If inpValue > 99 And inpValue < 32001 Then
                     mnuScanSpeed.Text = "Scan Speed=" & inpValue & " mS"
                     inScanSpeed = inpValue
@@ -76,7 +76,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                            "NOTE: Scan speeds below 400 mS may not work on all radios.", , "Invalid Scan Speed")
                 End If
             Case "MNUSCANPAUSE"
-                inpValue = Convert.ToInt32(NewFreq)
+                inpValue = Val(NewFreq)
                 If inpValue > 99 And inpValue < 32001 Then
                     inScanPause = inpValue
                     mnuScanPause.Text = "Scan Pause=" & inpValue & " mS"
@@ -84,7 +84,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                     MsgBox("You must enter pause value between 100 and 32000 milliseconds.", , "Scan Pause")
                 End If
             Case "MNUPOLLSPEED"
-                inpValue = Convert.ToInt32(NewFreq)
+                inpValue = Val(NewFreq)
                 If inpValue > 99 And inpValue < 32001 Then
                     mnuPollSpeed.Text = "Poll Speed=" & inpValue & " mS"
                     inPollSpeed = inpValue
@@ -129,7 +129,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
 InLineProblem:
                 MsgBox("Unable to set the time to " & NewFreq, , "Time Error")
             Case "MNUSMTRSET" ' Set Meter Threshold
-                inpValue = Convert.ToInt32(NewFreq)
+                inpValue = Val(NewFreq)
                 If inpValue < 1 Or inpValue > 255 Then
                     MsgBox("You must enter an S-Meter value between 1 and 255. Actual S-Meter range depends on the radio type.", , "Invalid S-Meter Threshold")
                 Else

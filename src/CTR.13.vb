@@ -588,7 +588,7 @@ exit_sub:
 						' segment becomes strName and the following ones fill CodePoint(1..3);
 						' CodePoint(0) is never used. The loop stops after three address lines
 						' or at the last segment.
-						startPoint = InStr(strMsg, vbLf)
+						startPoint = InStr(strMsg, vbLf) + 1
 						code = 0
 						Do
 							endPoint = InStr(startPoint + 1, strMsg, vbLf)

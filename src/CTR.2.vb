@@ -840,6 +840,11 @@ Partial Public Class CTR
             .Bounds = New Rectangle(0, 19, 242, 222)
             .CaptionVisible = False
         End With
+        ' The device's grid takes no typing and has no new row. A read-only DataGrid under Mono hides
+        ' the new row but then loses its rows when the program deletes or reloads entries, so the
+        ' style takes no typing and a tap on the new row goes back to the last entry.
+        Me.grdLogStyle.ReadOnly = True
+        AddHandler Me.grdLog.CurrentCellChanged, Sub() If Me.grdLog.CurrentRowIndex = logList.Rows.Count Then Me.BeginInvoke(New MethodInvoker(Sub() Me.grdLog.CurrentRowIndex = logList.Rows.Count - 1))
         With Me.pnlEditLog
             .Bounds = New Rectangle(0, 19, 233, 230)
             .Visible = False
@@ -1023,6 +1028,9 @@ Partial Public Class CTR
             .Bounds = New Rectangle(0, 19, 242, 222)
             .CaptionVisible = False
         End With
+        ' As grdLog: no typing, and no stay on the new row.
+        Me.grdListStyle.ReadOnly = True
+        AddHandler Me.grdList.CurrentCellChanged, Sub() If Me.grdList.CurrentRowIndex = freqList.Rows.Count Then Me.BeginInvoke(New MethodInvoker(Sub() Me.grdList.CurrentRowIndex = freqList.Rows.Count - 1))
         With Me.pnlEditList
             .Bounds = New Rectangle(0, 0, 233, 249)
             .Visible = False

@@ -195,7 +195,7 @@ Partial Public Class CTR
                                 End If
 
                                 ' The baud codes depend on the adapter type: index 1 sends 236
-                                ' here but 38 in the AirCable branch. Index 0 sends no baud
+                                ' here but 57 in the AirCable branch. Index 0 sends no baud
                                 ' command.
                                 Select Case cboBlueBaud.SelectedIndex
                                     Case 1
@@ -271,18 +271,20 @@ Partial Public Class CTR
                                 Select Case cboBlueBaud.SelectedIndex
 
                                     Case 1
-                                        blueBaud = "38"
+                                        blueBaud = "57"
                                     Case 2
-                                        blueBaud = "19"
+                                        blueBaud = "38"
                                     Case 3
-                                        blueBaud = "96"
+                                        blueBaud = "19"
                                     Case 4
-                                        blueBaud = "48"
+                                        blueBaud = "96"
                                     Case 5
-                                        blueBaud = "24"
+                                        blueBaud = "48"
                                     Case 6
+                                        blueBaud = "24"
+                                    Case 7
                                         blueBaud = "12"
-                                    ' Index 0 and any index past 6 send no baud command.
+                                    ' Index 0 and any index past 7 send no baud command.
                                     Case Else
                                         blueBaud = ""
 

@@ -31,14 +31,6 @@ Public Module CETests
         Return String.Join(" ", Calls("PlaySound ").Select(Function(l) Path.GetFileNameWithoutExtension(l.Substring(10).Split(" "c)(0))))
     End Function
 
-    ''' <summary>Presses a key on the test's X display with the pointer over the form, as a user
-    ''' presses a hardware button.</summary>
-    Private Sub Press(ByVal key As String)
-        Dim p As Drawing.Point = Rcvr.PointToScreen(New Drawing.Point(120, 230))
-        Process.Start(New ProcessStartInfo("xdotool", "mousemove " & p.X & " " & p.Y & " key " & key) With {.UseShellExecute = False}).WaitForExit()
-        Pump(200)
-    End Sub
-
     ''' <summary>Goes on-line in host mode to the radio stand-in on the port; InitializeRadio ends
     ''' with its second J4700.</summary>
     Private Sub GoOnLine(ByVal radio As StandIn, ByVal port As Integer)

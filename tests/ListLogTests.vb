@@ -53,6 +53,17 @@ Public Module ListLogTests
         Return String.Join(",", Rows(table).Select(Function(r) r.Split("|"c)(col)))
     End Function
 
+    ''' <summary>Types into a grid as a user would, over a cell and where a new row would be: the
+    ''' device's grid takes no typing, so neither row nor cell changes.</summary>
+    Private Sub TypeIntoGrid(ByVal grid As DataGrid, ByVal table As String)
+        Dim before As String = String.Join(";", Rows(table))
+        Dim cell As Rectangle = grid.GetCellBounds(0, 1)
+        Press("S n e a k y Return", grid, cell.X + 5, cell.Y + 5)
+        Press("Z Z Return", grid, cell.X + 5, cell.Bottom + cell.Height * (Rows(table).Count - 1) + 5)
+        Check(grid.CurrentRowIndex < Rows(table).Count, "the new row was taken")
+        CheckEqual(before, String.Join(";", Rows(table)), "typing into the grid")
+    End Sub
+
     Private Sub GoOnLine(ByVal radio As StandIn, ByVal port As Integer)
         Check(radio.Printed("listening"), "no radio")
         Rcvr.mnuHostAdrs.PerformClick()
@@ -152,6 +163,7 @@ Public Module ListLogTests
         Rcvr.mnuListAdd.PerformClick()
         Check(SawDialog("limited to 3 frequencies") And Not Rcvr.pnlEditList.Visible, "a 4th entry was not refused")
         CheckEqual(3, Rows("freqList").Count, "entries")
+        TypeIntoGrid(Rcvr.grdList, "freqList")
 
         Rcvr.mnuListSortName.PerformClick()
         CheckEqual("Alpha,Mike,WWV-5", Column("freqList", 1), "sorted by name")
@@ -300,6 +312,7 @@ Public Module ListLogTests
         Rcvr.mnuLogAdd.PerformClick()
         Check(SawDialog("limited to 3 log entries") And Not Rcvr.pnlEditLog.Visible, "a 4th entry was not refused")
         CheckEqual(3, Rows("logList").Count, "entries")
+        TypeIntoGrid(Rcvr.grdLog, "logList")
 
         Rcvr.grdLog.CurrentRowIndex = 0
         Answers.Enqueue("No")
@@ -408,6 +421,10 @@ Public Module ListLogTests
                 CheckEqual(before, menu.Text, "the setting after " & value)
             Next
         Next
+        Seen.Clear()
+        Rcvr.mnuScanSpeed.PerformClick()
+        KeyPad("")
+        Check(SawDialog("Invalid Scan Speed"), "an empty entry was not refused")
         CheckEqual(500, Rcvr.inScanSpeed, "scan speed kept")
     End Sub
 

@@ -38,7 +38,7 @@ Public Module QRZTests
         Rcvr.txtLogEditCall.Text = "W9XYZ"
         Rcvr.btnLogCallLookup.PerformClick()
         Check(SawDialog("WALTER Y. ZIMMER"), "no look-up message")
-        Check(Rcvr.txtLogEditName.Text.Contains("WALTER Y. ZIMMER"), "name: " & Rcvr.txtLogEditName.Text)
+        CheckEqual("WALTER Y. ZIMMER", Rcvr.txtLogEditName.Text, "name")
         CheckEqual("400 LAKE ROAD  MADISON, WI 53703  USA", Rcvr.txtLogEditQTH.Text, "QTH")
         Check(Not SawDialog("Overwrite"), "asked before filling empty fields")
 
@@ -51,8 +51,14 @@ Public Module QRZTests
         Answers.Enqueue("OK")
         Answers.Enqueue("Yes")
         Rcvr.btnLogCallLookup.PerformClick()
-        Check(Rcvr.txtLogEditName.Text.Contains("JUN SATO"), "name after Yes: " & Rcvr.txtLogEditName.Text)
+        CheckEqual("JUN SATO", Rcvr.txtLogEditName.Text, "name after Yes")
         CheckEqual("TOKYO  JAPAN", Rcvr.txtLogEditQTH.Text, "QTH after Yes")
+        Rcvr.btnLogEditOK.PerformClick()
+        Dim adif As String = Path.Combine(Path.GetTempPath(), "ctr-lookup.adi")
+        File.Delete(adif)
+        Answers.Enqueue(adif)
+        Rcvr.mnuSaveLog.PerformClick()
+        Check(File.ReadAllText(adif).Contains("<NAME:8>JUN SATO<"), "the saved name: " & File.ReadAllText(adif))
     End Sub
 
     Private Sub SpotLookup()

@@ -242,8 +242,15 @@ Public Module RadioTests
             Dim tty As String = Path.Combine(Path.GetTempPath(), "ttyBT" & port)
             radio = New StandIn("PCR1000", port & "")
             Check(radio.Printed("listening"), "the radio stand-in did not start")
-            serialLine = New StandIn("socat", "pty,link=" & tty & ",raw,echo=0 tcp:127.0.0.1:" & port)
-            Check(WaitFor(Function() File.Exists(tty)), "socat made no serial line")
+            ' Closing the port ends socat's serial line, as unplugging a cable would: each save
+            ' gets a new one.
+            Dim plugIn As Action = Sub()
+                                       If serialLine IsNot Nothing Then serialLine.Stop()
+                                       File.Delete(tty)
+                                       serialLine = New StandIn("socat", "pty,link=" & tty & ",raw,echo=0 tcp:127.0.0.1:" & port)
+                                       Check(WaitFor(Function() File.Exists(tty)), "socat made no serial line")
+                                   End Sub
+            plugIn()
             Environment.SetEnvironmentVariable("SERIALNET_COM5", tty)
             StartProgram()
             Rcvr.mnuCom5.PerformClick()
@@ -259,11 +266,17 @@ Public Module RadioTests
             Check(radio.Printed("RX ATSW20,157,0,1,1"), "the 38400 baud command")
             Check(radio.Printed("RX ATURST"), "the reset command")
             Check(SawDialog("The unit will operate at 38400 baud"), "no summary")
-            ' Closing the port ends socat's serial line, as unplugging a cable would.
-            serialLine.Stop()
-            File.Delete(tty)
-            serialLine = New StandIn("socat", "pty,link=" & tty & ",raw,echo=0 tcp:127.0.0.1:" & port)
-            Check(WaitFor(Function() File.Exists(tty)), "socat made no serial line")
+            plugIn()
+            Rcvr.mnuBluetooth.PerformClick()
+            Rcvr.cboBTType.SelectedIndex = 2
+            Rcvr.cboBlueBaud.SelectedIndex = 4
+            Answers.Enqueue("OK")
+            Answers.Enqueue("OK")
+            Rcvr.btnBlueSave.PerformClick()
+            Check(radio.Printed("RX SU,96"), "the Roving Networks 9600 baud command")
+            CheckEqual("Baud = 9600", Rcvr.mnuBaud.Text, "the baud menu")
+            plugIn()
+            Rcvr.cboBTType.SelectedIndex = 1
             radio.Clear()
             Rcvr.mnu38400.PerformClick()
             Rcvr.chkOnLine.Checked = True
