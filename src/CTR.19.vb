@@ -83,7 +83,6 @@ Partial Public Class CTR
         Dim stTmp As String
         Dim inCount As Integer
         Dim inResult As Integer
-        Static stBuffer As String = ""
 
         ' Re-entry guard: a call made while another is still running returns at once, without
         ' sending or receiving.

@@ -1,10 +1,11 @@
 Partial Public Class CTR
     Inherits System.Windows.Forms.Form
 
+    ' Kept between reads so a streamed record split across two reads survives; it is held here
+    ' (stBuffer for the socket) until the next record start letter arrives.
+    Private stPending As String = "", stBuffer As String = ""
+
     Private Sub SerialPort_OnRead(ByVal Data As String) Handles SerialPort.OnRead
-        ' Static so a streamed record split across two reads survives; it is held here until the
-        ' next record start letter arrives.
-        Static stPending As String = ""
         Dim bytData() As Byte, k As Integer
         Dim strData As String
         Dim strTemp As String
@@ -667,6 +668,14 @@ AddDigit:
         If mnuRadioDiagnostics.Checked Then Save2DXLog("Tx: " & msg, False)
 
         Try
+            ' Records that came in before a retune, the one held back too, were sent for the channel
+            ' being left: they are dropped, so they cannot pause, hold or stop a scan on the next.
+            If boStreaming And Mid(msg, 1, 2) = "K0" Then
+                stBuffer = ""
+                stPending = ""
+                If boComMode AndAlso socRadio.Available > 0 Then socRadio.Receive(New Byte(socRadio.Available - 1) {})
+                If Not boComMode Then SerialPort.Purge(True, False)
+            End If
             ' In host mode the command goes straight to the socket, so one sent while a reply is
             ' being read (a seek retuning from a scope record) still goes out.
             If boComMode Then
@@ -862,14 +871,18 @@ AddDigit:
         End If
 
         inDTMFTimer += tmrPoll.Interval
-        ' A frequency kept for inMaxHistoryTimer goes into the history.
+        ' A frequency kept for inMaxHistoryTimer, or with the timer set there, goes into the history
+        ' once; one past it, the timer waits for the next frequency.
         If txtFreq.Text <> stHistoryFreq Then
             stHistoryFreq = txtFreq.Text
             inHistoryTimer = 0
         ElseIf inHistoryTimer < inMaxHistoryTimer Then
-            inHistoryTimer += tmrPoll.Interval
+            inHistoryTimer = Math.Min(inHistoryTimer + tmrPoll.Interval, inMaxHistoryTimer)
         End If
-        If inHistoryTimer >= inMaxHistoryTimer And Trim(txtFreq.Text) <> "" Then ChkCBOHistory(txtFreq.Text)
+        If inHistoryTimer = inMaxHistoryTimer And Trim(txtFreq.Text) <> "" Then
+            ChkCBOHistory(txtFreq.Text)
+            inHistoryTimer += 1
+        End If
 
         If inScanning > 0 Then
             ' A pause or hold runs out, and the scan moves on in the same tick, before the signal

@@ -435,8 +435,15 @@ Public Module ListLogTests
             StopProgram()
             StartProgram("<Cancel>", newInstall:=False)
             CheckEqual(2, Rcvr.cboHistory.Items.Count, "history after a restart")
+            ' On-line again on a frequency kept past the history time, cleared, it stays cleared.
+            Rcvr.inMaxHistoryTimer = 300
+            radio.Clear()
+            Rcvr.chkOnLine.Checked = True
+            Check(radio.Printed("RX J4700", 15000), "not on-line again")
+            Pump(1000)
             Rcvr.mnuClearHistory.PerformClick()
-            Check(Rcvr.cboHistory.Items.Count = 0 And Not Rcvr.cboHistory.Visible, "Clear History")
+            Pump(600)
+            Check(Rcvr.cboHistory.Items.Count = 0 And Not Rcvr.cboHistory.Visible, "Clear History: " & String.Join("|", Rcvr.cboHistory.Items.Cast(Of String)()))
         Finally
             StopProgram()
             radio.Stop()

@@ -17,7 +17,7 @@ Public Module ScanTests
         Harness.Run("unsquelch: pause moves on after Scan Pause, hold stays, stop ends the scan", AddressOf UnsquelchRules)
         Harness.Run("S-meter: a signal under the threshold is passed, one at it pauses or stops", AddressOf SMeterRules)
         Harness.Run("scan speed sets the step rate; a speed out of range is refused", AddressOf ScanSpeed)
-        Harness.Run("save scan activity keeps a stop on a signal, not a stop by the user", AddressOf SaveScanActivity)
+        Harness.Run("save scan activity keeps a pause or stop on a signal, not a stop by the user", AddressOf SaveScanActivity)
         Harness.Run("a frequency kept 5 seconds goes into the history once", AddressOf HistoryTimer)
     End Sub
 
@@ -361,6 +361,16 @@ Public Module ScanTests
         StartScan(0)
     End Sub
 
+    ''' <summary>Pumps until the radio is tuned to hz; the frequencies shown while the scan paused.</summary>
+    Private Function PausesUntil(ByVal hz As Long) As List(Of String)
+        Dim shown As New List(Of String)
+        Check(WaitFor(Function()
+                          If Rcvr.inScanning > 0 And Not shown.Contains(Rcvr.txtFreq.Text) Then shown.Add(Rcvr.txtFreq.Text)
+                          Return Tunes().Contains(hz)
+                      End Function, 8000), "the scan did not reach " & hz & ": " & String.Join(",", Tunes()))
+        Return shown
+    End Function
+
     Private Sub UnsquelchRules()
         OnLine("14207000:9")
         Try
@@ -370,7 +380,9 @@ Public Module ScanTests
             Check(WaitFor(Function() Rcvr.inScanning > 0), "no pause on the carrier")
             Dim f As Long = Hz(Rcvr.txtFreq.Text)
             Check(Math.Abs(f - 14207000) <= 1400, "paused at " & f)
-            Check(TunedTo(14209000, 6000), "the pause did not end: " & String.Join(",", Tunes()))
+            ' The carrier is heard 1.4 kHz either side; the channel after it must not pause.
+            Dim p As List(Of String) = PausesUntil(14210000)
+            Check(p.All(Function(s) Math.Abs(Hz(s) - 14207000) <= 1400), "paused off the carrier: " & String.Join("|", p))
             Rcvr.btnCtrlScan.PerformClick()
 
             Rcvr.mnuUnSqHold.PerformClick()
@@ -433,7 +445,7 @@ Public Module ScanTests
     End Sub
 
     Private Sub SaveScanActivity()
-        OnLine("14207000:9")
+        OnLine("14207000:9 14250000:9 14280000:12")
         Try
             Dim list As DataTable = CType(GetField("freqList"), DataTable)
             Rcvr.mnuSaveScanActivity.PerformClick()
@@ -446,9 +458,21 @@ Public Module ScanTests
             Pump(500)
             CheckEqual(1, list.Rows.Count, "list rows after a stop by the user")
 
+            ' Pause on S-Mtr>=10 over an S9 and an S9+30 channel: only the strong one pauses and is kept.
+            Choose(Rcvr.mnuScanPause, "600")
+            Choose(Rcvr.mnuSMtrSet, "10")
+            Rcvr.mnuSMtrPause.PerformClick()
+            Tune("14.24")
+            Rcvr.cboSliderRes.SelectedIndex = 8
+            StartScan(0)
+            CheckEqual("  14.280.000", String.Join("|", PausesUntil(14300000)), "channels paused")
+            Rcvr.btnCtrlScan.PerformClick()
+            CheckEqual("  14.280.000", String.Join("|", list.Rows.Cast(Of DataRow)().Skip(1).Select(Function(r) r(2))), "channels kept")
+
+            Rcvr.mnuUnSqStop.PerformClick()
             ScanToCarrier()
-            Check(WaitFor(Function() list.Rows.Count = 2), "the stop on the signal was not kept")
-            Dim row As DataRow = list.Rows(1)
+            Check(WaitFor(Function() list.Rows.Count = 3), "the stop on the signal was not kept")
+            Dim row As DataRow = list.Rows(2)
             CheckEqual(Rcvr.txtFreq.Text, CStr(row(2)), "frequency kept")
             Check(CStr(row(9)).StartsWith("Scan - " & Date.UtcNow.ToString("d")), "note " & CStr(row(9)))
         Finally
