@@ -796,8 +796,9 @@ Partial Public Class CTR
         For Each prg As ProgressBar In New ProgressBar() {Me.prgVolume, Me.prgSquelch, Me.prgIFShift, Me.prgDSP}
             prg.Maximum = 255
         Next
+        ' AGC and ATT end where SetDisplayMode puts NB and AFC in landscape.
         With Me.chkAGC
-            .Bounds = New Rectangle(16, 192, 50, 20)
+            .Bounds = New Rectangle(16, 192, 39, 20)
             .Text = "AGC"
         End With
         With Me.chkNB
@@ -805,7 +806,7 @@ Partial Public Class CTR
             .Text = "NB"
         End With
         With Me.chkATT
-            .Bounds = New Rectangle(121, 192, 50, 20)
+            .Bounds = New Rectangle(121, 192, 39, 20)
             .Text = "ATT"
         End With
         With Me.chkAFC
@@ -813,13 +814,16 @@ Partial Public Class CTR
             .Text = "AFC"
         End With
         With Me.chkDTMF
-            .Bounds = New Rectangle(16, 216, 56, 20)
+            .Bounds = New Rectangle(16, 216, 56, 16)
             .Text = "DTMF"
         End With
         Me.txtDTMF.Bounds = New Rectangle(72, 214, 160, 20)
         '
         'Log tab
         '
+        ' The log and list editors fill their pages (the log's below the Op row) and scroll where a page is
+        ' shorter than they are (landscape).
+        Me.tabLog.Padding = New Padding(0, 19, 0, 0)
         Me.tabLog.Controls.AddRange(New Control() {Me.pnlEditLog, Me.lblLogName, Me.lblLogModified, Me.Label8, Me.txtUser, Me.grdLog})
         With Me.lblLogName
             .Bounds = New Rectangle(0, 2, 120, 15)
@@ -841,7 +845,8 @@ Partial Public Class CTR
             .CaptionVisible = False
         End With
         With Me.pnlEditLog
-            .Bounds = New Rectangle(0, 19, 233, 230)
+            .Dock = DockStyle.Fill
+            .AutoScroll = True
             .Visible = False
             .Controls.AddRange(New Control() {Me.tabLogEdit, Me.lblLogEditEntryNum, Me.hscLogEditSelect, Me.btnLogEditOK, Me.btnLogEditApply, _
                 Me.btnLogEditCancel, Me.btnLogEditDelete, Me.txtLogEditReturn})
@@ -1019,12 +1024,15 @@ Partial Public Class CTR
             .Text = "Modified"
             .Visible = False
         End With
+        ' The small font shows a whole frequency above 100 MHz (" 146.520.000") in the RxFreq column.
+        Me.grdList.Font = fntSmall
         With Me.grdList
             .Bounds = New Rectangle(0, 19, 242, 222)
             .CaptionVisible = False
         End With
         With Me.pnlEditList
-            .Bounds = New Rectangle(0, 0, 233, 249)
+            .Dock = DockStyle.Fill
+            .AutoScroll = True
             .Visible = False
             .Controls.AddRange(New Control() {Me.lblListEdit, Me.cboEditListHeader, Me.chkListPriority, Me.btnEditSend2Radio, Me.Label25, Me.txtListName, _
                 Me.Label26, Me.txtListRxFreq, Me.Label27, Me.cboListRxMode, Me.lblListFilter, Me.cboListFilter, Me.lblListTnType, Me.cboListToneType, _
@@ -1125,6 +1133,8 @@ Partial Public Class CTR
         '
         'DX tab
         '
+        ' The spot list fills the page below the buttons, so its newest line stays on the page in landscape too.
+        Me.tabDX.Padding = New Padding(0, 72, 0, 7)
         Me.tabDX.Controls.AddRange(New Control() {Me.pnlCallLookUp, Me.pnlDXFilter, Me.cboDXClstrAdrs, Me.btnDXClstrConn, Me.txtDXClstrTxData, Me.cboDXClstrTxData, _
             Me.btnDXClstrTx, Me.btnDXClstrClr, Me.chkDXClstrScan4DX, Me.btnDXLookupCall, Me.btnDXFilter, Me.lstLog})
         With Me.cboDXClstrAdrs
@@ -1161,7 +1171,7 @@ Partial Public Class CTR
             .Text = "Filter"
         End With
         With Me.lstLog
-            .Bounds = New Rectangle(0, 72, 236, 170)
+            .Dock = DockStyle.Fill
             .Font = fntSmall
         End With
         With Me.pnlDXFilter
@@ -1221,12 +1231,13 @@ Partial Public Class CTR
             .Controls.AddRange(New Control() {Me.lblKeyPad, Me.txtFreqInput, Me.btn7, Me.btn8, Me.btn9, Me.btnEsc, Me.btnClr, Me.btn4, Me.btn5, Me.btn6, _
                 Me.btnBack, Me.btnPlus, Me.btn1, Me.btn2, Me.btn3, Me.btnMinus, Me.btnOK, Me.btn0, Me.btnDot, Me.txtKeyPadReturnType})
         End With
+        ' In landscape EnableKeyPad puts the pad's top 9 px above the form, so the title sits low in its bar.
         With Me.lblKeyPad
-            .Bounds = New Rectangle(0, 0, 202, 16)
-            .TextAlign = ContentAlignment.MiddleCenter
+            .Bounds = New Rectangle(0, 0, 202, 22)
+            .TextAlign = ContentAlignment.BottomCenter
         End With
         With Me.txtFreqInput
-            .Bounds = New Rectangle(2, 18, 198, 26)
+            .Bounds = New Rectangle(2, 23, 198, 24)
             .Font = fntBig
             .Multiline = True
             .TextAlign = HorizontalAlignment.Center

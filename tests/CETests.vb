@@ -16,7 +16,7 @@ Public Module CETests
         Harness.Run("Set UTC Time takes H:MM as seconds 0 and refuses bad entries", AddressOf SetUtcTimeEntries)
         Harness.Run("hardware buttons: registered on-line, keys reach ButtonPressed, released off-line", AddressOf HardwareButtons)
         Harness.Run("hardware buttons: none unless enabled; Up/Down step the history by scan type", AddressOf HardwareButtonsByScanType)
-        Harness.Run("SetDisplayMode lays out landscape at 320 wide and portrait at 240 x 320", AddressOf ScreenLayouts)
+        Harness.Run("SetDisplayMode lays out landscape at 320 wide and portrait at 240 x 320; landscape editors reach OK", AddressOf ScreenLayouts)
         Harness.Run("SetDisplayMode forces other sizes to portrait, and 320 wide to 240 high", AddressOf ScreenSizesForced)
     End Sub
 
@@ -239,12 +239,32 @@ Public Module CETests
         CheckEqual(New Drawing.Size(322, 142), Rcvr.grdList.Size, "landscape list grid")
         CheckEqual(New Drawing.Size(320, 184), Rcvr.pnlLev.Size, "landscape levels panel")
         CheckEqual(New Drawing.Size(320, 192), Rcvr.tabCtrl.Size, "landscape tabs")
+        Dim boxes As List(Of Control) = Rcvr.pnlLev.Controls.OfType(Of CheckBox)().Cast(Of Control)().Concat({Rcvr.txtDTMF}).ToList()
+        For Each box As Control In boxes
+            Check(Not boxes.Exists(Function(c) c IsNot box AndAlso c.Bounds.IntersectsWith(box.Bounds)), box.Text & " covers another Levels control")
+        Next
+        Rcvr.tabCtrl.SelectedIndex = 2
+        Rcvr.mnuLogAdd.PerformClick()
+        CheckOnPage(Rcvr.pnlEditLog, Rcvr.btnLogEditOK)
+        Rcvr.btnLogEditCancel.PerformClick()
+        Rcvr.tabCtrl.SelectedIndex = 3
+        Rcvr.mnuListAdd.PerformClick()
+        CheckOnPage(Rcvr.pnlEditList, Rcvr.btnListEditOk)
+        Rcvr.btnListEditCancel.PerformClick()
         Rcvr.Size = New Drawing.Size(240, 320)
         Check(WaitFor(Function() Rcvr.chkOnLine.Left = 175, 2000), "no portrait layout")
         CheckEqual(New Drawing.Rectangle(7, 216, 155, 24), Rcvr.lblNotes.Bounds, "portrait notes")
         CheckEqual(240 - Rcvr.btnCallLookupExit.Width, Rcvr.btnCallLookupExit.Left, "portrait look-up exit button")
         CheckEqual(New Drawing.Size(242, 222), Rcvr.grdList.Size, "portrait list grid")
         CheckEqual(New Drawing.Size(240, 272), Rcvr.tabCtrl.Size, "portrait tabs")
+    End Sub
+
+    ''' <summary>Scrolls the editor to its button, which must then lie whole on the editor's tab page.</summary>
+    Private Sub CheckOnPage(ByVal editor As Panel, ByVal button As Button)
+        Pump(200)
+        editor.ScrollControlIntoView(button)
+        Dim page As Control = editor.Parent
+        Check(page.RectangleToScreen(page.ClientRectangle).Contains(button.RectangleToScreen(button.ClientRectangle)), button.Text & " is off its page at " & button.Top)
     End Sub
 
     Private Sub ScreenSizesForced()
