@@ -439,8 +439,7 @@ Public Module ListLogTests
             For Each f As String In {"5", "7.1"}
                 Tap(Rcvr.txtFreq)
                 KeyPad(f)
-                Dim n As Integer = Rcvr.cboHistory.Items.Count
-                Check(WaitFor(Function() Rcvr.cboHistory.Items.Count = n + 1, 3000), f & " did not enter the history")
+                Check(WaitFor(Function() Rcvr.cboHistory.Items.Count > 0 AndAlso CStr(Rcvr.cboHistory.Items(0)).StartsWith(Rcvr.txtFreq.Text), 3000), f & " did not enter the history")
             Next
             CheckEqual("   7.100.000 CW|   5.000.000 AM", String.Join("|", Rcvr.cboHistory.Items.Cast(Of String)().Select(Function(s) s.Substring(0, 12) & " " & Trim(s.Substring(12)))), "the history, newest first")
             ' A pick in another mode than the tuned one.
