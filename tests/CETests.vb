@@ -34,12 +34,7 @@ Public Module CETests
     ''' <summary>Goes on-line in host mode to the radio stand-in on the port; InitializeRadio ends
     ''' with its second J4700.</summary>
     Private Sub GoOnLine(ByVal radio As StandIn, ByVal port As Integer)
-        Rcvr.mnuHostAdrs.PerformClick()
-        KeyPad("127.0.0.1")
-        Rcvr.mnuHostPort.PerformClick()
-        KeyPad(CStr(port))
-        radio.Clear()
-        Rcvr.chkOnLine.Checked = True
+        HostOnLine(radio, port)
         Check(WaitFor(Function() radio.Lines().Where(Function(l) l.Contains("RX J4700")).Count() = 2, 15000), "the radio was not initialised: " & String.Join("|", radio.Lines()) & " on-line " & Rcvr.chkOnLine.Checked & ", " & Rcvr.lblNotes.Text)
     End Sub
 

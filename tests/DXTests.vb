@@ -138,19 +138,9 @@ Public Module DXTests
         Try
             Check(radio.Printed("listening"), "the radio stand-in did not start")
             StartProgram()
-            Rcvr.mnuHostAdrs.PerformClick()
-            KeyPad("127.0.0.1")
-            Rcvr.mnuHostPort.PerformClick()
-            KeyPad(CStr(radioPort))
-            Rcvr.chkOnLine.Checked = True
+            HostOnLine(radio, radioPort)
             Check(radio.Printed("RX J4700", 15000), "the radio did not go on-line")
-            Rcvr.tabCtrl.SelectedIndex = 4
-            Answers.Enqueue("127.0.0.1:" & ClusterPort)
-            Rcvr.mnuDXClstrAddAdrs.PerformClick()
-            LogIn()
-            Rcvr.btnDXFilter.PerformClick()
-            Rcvr.btnDXSelectAll.PerformClick()
-            Rcvr.btnDXFilterOk.PerformClick()
+            ConnectAllBands()
             Post("DX 14025.0 JA1ZZZ CQ up 2 listening")
             CheckEqual("", Trim(Convert.ToString(GetField("stDXCall"))), "a spot was taken as picked before the user picked it")
 
@@ -199,13 +189,7 @@ Public Module DXTests
         StartCluster()
         Try
             StartProgram()
-            Rcvr.tabCtrl.SelectedIndex = 4
-            Answers.Enqueue("127.0.0.1:" & ClusterPort)
-            Rcvr.mnuDXClstrAddAdrs.PerformClick()
-            LogIn()
-            Rcvr.btnDXFilter.PerformClick()
-            Rcvr.btnDXSelectAll.PerformClick()
-            Rcvr.btnDXFilterOk.PerformClick()
+            ConnectAllBands()
 
             Answers.Enqueue(dxLog)
             Rcvr.mnuSaveDX2Log.PerformClick()
@@ -244,13 +228,7 @@ Public Module DXTests
         StartCluster()
         Try
             StartProgram()
-            Rcvr.tabCtrl.SelectedIndex = 4
-            Answers.Enqueue("127.0.0.1:" & ClusterPort)
-            Rcvr.mnuDXClstrAddAdrs.PerformClick()
-            LogIn()
-            Rcvr.btnDXFilter.PerformClick()
-            Rcvr.btnDXSelectAll.PerformClick()
-            Rcvr.btnDXFilterOk.PerformClick()
+            ConnectAllBands()
             Post("DX 14025.0 JA1ZZZ one")
             Post("DX 14026.0 JA1ZZZ two")
             Check(Not SawDialog("DEMO VERSION LIMIT"), "the limit came before the third spot")
@@ -279,6 +257,17 @@ Public Module DXTests
         ClusterPort = FreePort()
         Cluster = New StandIn("DXCluster", CStr(ClusterPort))
         Check(Cluster.Printed("listening"), "the cluster stand-in did not start")
+    End Sub
+
+    ''' <summary>On the DX tab, adds the cluster's address, logs in and shows the spots of every band.</summary>
+    Private Sub ConnectAllBands()
+        Rcvr.tabCtrl.SelectedIndex = 4
+        Answers.Enqueue("127.0.0.1:" & ClusterPort)
+        Rcvr.mnuDXClstrAddAdrs.PerformClick()
+        LogIn()
+        Rcvr.btnDXFilter.PerformClick()
+        Rcvr.btnDXSelectAll.PerformClick()
+        Rcvr.btnDXFilterOk.PerformClick()
     End Sub
 
     ''' <summary>Connects to the chosen address and answers the login from the Tx box.</summary>

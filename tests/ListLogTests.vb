@@ -66,11 +66,7 @@ Public Module ListLogTests
 
     Private Sub GoOnLine(ByVal radio As StandIn, ByVal port As Integer)
         Check(radio.Printed("listening"), "no radio")
-        Rcvr.mnuHostAdrs.PerformClick()
-        KeyPad("127.0.0.1")
-        Rcvr.mnuHostPort.PerformClick()
-        KeyPad(CStr(port))
-        Rcvr.chkOnLine.Checked = True
+        HostOnLine(radio, port)
         Check(radio.Printed("RX J4700", 15000), "not on-line")
     End Sub
 

@@ -24,11 +24,7 @@ Public Module RadioTests
         radio = New StandIn("PCR1000", port & " " & signals)
         Check(radio.Printed("listening"), "the radio stand-in did not start")
         StartProgram()
-        Rcvr.mnuHostAdrs.PerformClick()
-        KeyPad("127.0.0.1")
-        Rcvr.mnuHostPort.PerformClick()
-        KeyPad(CStr(port))
-        Rcvr.chkOnLine.Checked = True
+        HostOnLine(radio, port)
         Check(radio.Printed("RX J4701", 15000) Or radio.Printed("RX J4700", 100), "InitializeRadio did not reach the radio")
         radio.Clear()
     End Sub

@@ -29,11 +29,7 @@ Public Module ScanTests
         Radio = New StandIn("PCR1000", port & " " & signals)
         Check(Radio.Printed("listening"), "the radio stand-in did not start")
         StartProgram()
-        Rcvr.mnuHostAdrs.PerformClick()
-        KeyPad("127.0.0.1")
-        Rcvr.mnuHostPort.PerformClick()
-        KeyPad(CStr(port))
-        Rcvr.chkOnLine.Checked = True
+        HostOnLine(Radio, port)
         Check(Radio.Printed("RX J4700", 15000), "the radio was not initialised")
     End Sub
 
