@@ -1029,11 +1029,11 @@ Partial Public Class CTR
             .Text = "Modified"
             .Visible = False
         End With
-        ' The small font shows a whole frequency above 100 MHz (" 146.520.000") in the RxFreq column.
-        Me.grdList.Font = fntSmall
         With Me.grdList
             .Bounds = New Rectangle(0, 19, 242, 222)
             .CaptionVisible = False
+            ' The small font shows a whole frequency above 100 MHz (" 146.520.000") in the RxFreq column.
+            .Font = fntSmall
         End With
         ' As grdLog: no typing, and no stay on the new row.
         Me.grdListStyle.ReadOnly = True
