@@ -843,12 +843,16 @@ Partial Public Class CTR
         With Me.grdLog
             .Bounds = New Rectangle(0, 19, 242, 222)
             .CaptionVisible = False
+            ' The small font shows a whole Date-Time ("12/16/2026 01:18:45") in its 112 wide column.
+            .Font = fntSmall
         End With
         ' The device's grid takes no typing and has no new row. A read-only DataGrid under Mono hides
         ' the new row but then loses its rows when the program deletes or reloads entries, so the
         ' style takes no typing and a tap on the new row goes back to the last entry.
         Me.grdLogStyle.ReadOnly = True
         AddHandler Me.grdLog.CurrentCellChanged, Sub() If Me.grdLog.CurrentRowIndex = logList.Rows.Count Then Me.BeginInvoke(New MethodInvoker(Sub() Me.grdLog.CurrentRowIndex = logList.Rows.Count - 1))
+        ' The device's grid has no edit box, so a tapped cell shows the table's value after any change.
+        AddHandler Me.grdLog.ControlAdded, Sub(s, e) If TypeOf e.Control Is TextBox Then AddHandler e.Control.VisibleChanged, Sub() e.Control.Hide()
         With Me.pnlEditLog
             .Dock = DockStyle.Fill
             .AutoScroll = True
@@ -1038,6 +1042,7 @@ Partial Public Class CTR
         ' As grdLog: no typing, and no stay on the new row.
         Me.grdListStyle.ReadOnly = True
         AddHandler Me.grdList.CurrentCellChanged, Sub() If Me.grdList.CurrentRowIndex = freqList.Rows.Count Then Me.BeginInvoke(New MethodInvoker(Sub() Me.grdList.CurrentRowIndex = freqList.Rows.Count - 1))
+        AddHandler Me.grdList.ControlAdded, Sub(s, e) If TypeOf e.Control Is TextBox Then AddHandler e.Control.VisibleChanged, Sub() e.Control.Hide()
         With Me.pnlEditList
             .Dock = DockStyle.Fill
             .AutoScroll = True
@@ -1380,5 +1385,11 @@ Partial Public Class CTR
     End Sub
 
 #End Region
+
+    ''' <summary>The device's grids take no keys: the Delete key removes no entry from either.</summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If (keyData And Keys.KeyCode) = Keys.Delete AndAlso (Me.grdList.ContainsFocus OrElse Me.grdLog.ContainsFocus) Then Return True
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
 
 End Class

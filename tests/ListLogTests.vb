@@ -11,7 +11,7 @@ Public Module ListLogTests
         Harness.Run("list menus: demo limit, sorts, * marks, Track Selected, delete keeping one", AddressOf ListMenus)
         Harness.Run("list open: the header check, the offset decimal, the demo limit", AddressOf ListOpen)
         Harness.Run("log: the Log button, Log-Options Add, save as ADIF, New Log, open it again", AddressOf LogJob)
-        Harness.Run("log editor: the bar, Apply, Now, QSL, user tags, Cancel, demo limit, delete", AddressOf LogEditor)
+        Harness.Run("log editor: the bar, Apply, Now, QSL, user tags, Cancel, demo limit, delete, a tapped cell on open", AddressOf LogEditor)
         Harness.Run("ADIF: the four date formats, unknown tags, the demo limit on open", AddressOf LogAdif)
         Harness.Run("settings: options, About, Lock, Use Mode, key pad, Icom, COM, baud, kept at restart", AddressOf SettingsJob)
         Harness.Run("key pad settings out of range are refused", AddressOf SettingsRanges)
@@ -53,15 +53,19 @@ Public Module ListLogTests
         Return String.Join(",", Rows(table).Select(Function(r) r.Split("|"c)(col)))
     End Function
 
-    ''' <summary>Types into a grid as a user would, over a cell and where a new row would be: the
-    ''' device's grid takes no typing, so neither row nor cell changes.</summary>
+    ''' <summary>Types into a grid as a user would, over a cell and where a new row would be, and
+    ''' presses Delete on a row picked by its header, with the focus in the grid as a tap on its tab
+    ''' leaves it: the device's grid takes no keys, so neither row nor cell changes.</summary>
     Private Sub TypeIntoGrid(ByVal grid As DataGrid, ByVal table As String)
         Dim before As String = String.Join(";", Rows(table))
         Dim cell As Rectangle = grid.GetCellBounds(0, 1)
         Press("S n e a k y Return", grid, cell.X + 5, cell.Y + 5)
         Press("Z Z Return", grid, cell.X + 5, cell.Bottom + cell.Height * (Rows(table).Count - 1) + 5)
         Check(grid.CurrentRowIndex < Rows(table).Count, "the new row was taken")
-        CheckEqual(before, String.Join(";", Rows(table)), "typing into the grid")
+        Dim header As Rectangle = grid.GetCellBounds(1, 0)
+        grid.Focus()
+        Press("Delete", grid, header.X - 5, header.Y + 5)
+        CheckEqual(before, String.Join(";", Rows(table)), "typing or Delete in the grid")
     End Sub
 
     Private Sub GoOnLine(ByVal radio As StandIn, ByVal port As Integer)
@@ -319,6 +323,19 @@ Public Module ListLogTests
             Rcvr.mnuLogDelete.PerformClick()
         Next
         CheckEqual(New String("|"c, 20), String.Join(";", Rows("logList")), "the only entry is blanked")
+
+        Dim adi As String = TempFile("a1a.adi")
+        File.WriteAllText(adi, "<eoh>" & vbCrLf & "<CALL:3>A1A<EOR>")
+        Dim cell As Rectangle = Rcvr.grdLog.GetCellBounds(0, 1)
+        ' A tap on row 1's Call cell, then Open Log.
+        Press("shift", Rcvr.grdLog, cell.X + 5, cell.Y + 5)
+        Answers.Enqueue("No")
+        FileMenu(Rcvr.mnuOpenLog, adi)
+        CheckEqual("A1A", Rcvr.grdLog(0, 1), "the opened call")
+        For Each box As TextBox In Rcvr.grdLog.Controls.OfType(Of TextBox)().Where(Function(b) b.Visible)
+            Dim under As DataGrid.HitTestInfo = Rcvr.grdLog.HitTest(box.Left + 2, box.Top + 2)
+            CheckEqual(Rcvr.grdLog(under.Row, under.Column), box.Text, "a tapped cell after Open Log")
+        Next
     End Sub
 
     Private Sub LogAdif()
