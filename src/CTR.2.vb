@@ -848,9 +848,10 @@ Partial Public Class CTR
         End With
         ' The device's grid takes no typing and has no new row. A read-only DataGrid under Mono hides
         ' the new row but then loses its rows when the program deletes or reloads entries, so the
-        ' style takes no typing and a tap on the new row goes back to the last entry.
+        ' style takes no typing and a tap on the new row goes back to the last entry. With no entry
+        ' (Mono's grid hangs on row -1) the grid's new row is dropped, or the next Add keeps it blank.
         Me.grdLogStyle.ReadOnly = True
-        AddHandler Me.grdLog.CurrentCellChanged, Sub() If Me.grdLog.CurrentRowIndex = logList.Rows.Count Then Me.BeginInvoke(New MethodInvoker(Sub() Me.grdLog.CurrentRowIndex = logList.Rows.Count - 1))
+        AddHandler Me.grdLog.CurrentCellChanged, Sub() If Me.grdLog.CurrentRowIndex = logList.Rows.Count Then Me.BeginInvoke(New MethodInvoker(Sub() If logList.Rows.Count > 0 Then Me.grdLog.CurrentRowIndex = logList.Rows.Count - 1 Else Me.BindingContext(logList).CancelCurrentEdit()))
         ' The device's grid has no edit box, so a tapped cell shows the table's value after any change.
         AddHandler Me.grdLog.ControlAdded, Sub(s, e) If TypeOf e.Control Is TextBox Then AddHandler e.Control.VisibleChanged, Sub() e.Control.Hide()
         With Me.pnlEditLog
@@ -1041,7 +1042,7 @@ Partial Public Class CTR
         End With
         ' As grdLog: no typing, and no stay on the new row.
         Me.grdListStyle.ReadOnly = True
-        AddHandler Me.grdList.CurrentCellChanged, Sub() If Me.grdList.CurrentRowIndex = freqList.Rows.Count Then Me.BeginInvoke(New MethodInvoker(Sub() Me.grdList.CurrentRowIndex = freqList.Rows.Count - 1))
+        AddHandler Me.grdList.CurrentCellChanged, Sub() If Me.grdList.CurrentRowIndex = freqList.Rows.Count Then Me.BeginInvoke(New MethodInvoker(Sub() If freqList.Rows.Count > 0 Then Me.grdList.CurrentRowIndex = freqList.Rows.Count - 1 Else Me.BindingContext(freqList).CancelCurrentEdit()))
         AddHandler Me.grdList.ControlAdded, Sub(s, e) If TypeOf e.Control Is TextBox Then AddHandler e.Control.VisibleChanged, Sub() e.Control.Hide()
         With Me.pnlEditList
             .Dock = DockStyle.Fill

@@ -209,6 +209,17 @@ Public Module ListLogTests
         FileMenu(Rcvr.mnuOpenList, bad)
         Check(SawDialog("is not a valid CTR List file"), "no Name header")
         CheckEqual("WWV-5", Column("freqList", 1), "list after a refused file")
+        Dim empty As String = TempFile("empty.csv")
+        File.WriteAllLines(empty, {"Name,RxFreq,RxMode,Shift,Offset,TnType,TnCode,Show,Notes"})
+        FileMenu(Rcvr.mnuOpenList, empty)
+        Pump(300)
+        CheckEqual(0, Rows("freqList").Count, "entries of a list with none")
+        Rcvr.tabCtrl.SelectedTab = Rcvr.tabList
+        Rcvr.mnuListAdd.PerformClick()
+        Check(Rcvr.pnlEditList.Visible, "Add after a list with none")
+        Rcvr.btnListEditOk.PerformClick()
+        CheckEqual(1, Rows("freqList").Count, "entries after Add to a list with none")
+        Answers.Enqueue("No")
 
         Rcvr.mnuDecimalComma.PerformClick()
         Dim csv As String = TempFile("four.csv")
@@ -358,6 +369,11 @@ Public Module ListLogTests
             CheckEqual(shown(i), Column("logList", 0), formats(i).Text & " read back")
         Next
 
+        Dim empty As String = TempFile("empty.adi")
+        File.WriteAllText(empty, "header only")
+        FileMenu(Rcvr.mnuOpenLog, empty)
+        Pump(300)
+        CheckEqual(0, Rows("logList").Count, "entries of a log with none")
         Dim other As String = TempFile("other.adi")
         File.WriteAllText(other, "another logger <eoh>" & vbCrLf & "<call:4>K1AA<gridsquare:4>FN31<qsl_rcvd:1>Y<iota:6>NA-001<eor>" & vbCrLf &
                           "<CALL:4>K2BB<IOTA:6>NA-002<SIG:3>WWF<A:1>1<B:1>2<EOR><CALL:4>K3CC<EOR><CALL:4>K4DD<EOR>")
