@@ -33,7 +33,13 @@ Partial Public Class CTR
             ' name stay as they were.
             If .ShowDialog() = DialogResult.Cancel Then Exit Sub
             If .FileName.Length > 0 Then
-                saveStr = File.CreateText(.FileName)
+                ' A file that cannot be written leaves the log and its modified mark as they were.
+                Try
+                    saveStr = File.CreateText(.FileName)
+                Catch
+                    MsgBox("Failed to open " + .FileName, 0, "File Open Fail")
+                    Exit Sub
+                End Try
                 saveStr.WriteLine("" & stDefaultName & " " & stVersion & " Log File (ADIF v1.00 Format)")
                 saveStr.WriteLine("CTR is (C)2005 by Alex Example - X0EXA")
                 If txtUser.Text.Length > 0 Then
@@ -75,7 +81,7 @@ Partial Public Class CTR
                                                 MsgBox("Unknown Date Format - must use [/], [.], or [-] format." & Chr(13) & "Unable to save log file.", 0, "Date Format Error")
                                                 ' The jump skips the rows that are left. Rows
                                                 ' already written stay in the file, and the file is
-                                                ' still closed and the log marked as saved.
+                                                ' still closed, but the log stays marked modified.
                                                 GoTo closeSaveFile
                                             End If
                                         End If
@@ -257,6 +263,8 @@ Partial Public Class CTR
 closeSaveFile:
             saveStr.Flush() 'assure last data output to file buffer
             saveStr.Close() 'close the file after flushing buffer
+            ' A save cut short by a date error leaves the log's name and modified mark as they were.
+            If rowCnt < logList.Rows.Count Then Exit Sub
             lblLogName.Text = .FileName 'post new file name
             lblLogModified.Visible = False
             boLogModified = False 'resets log flag to false

@@ -410,14 +410,19 @@ InLineProblem:
             Select Case baudRate
                 Case 38400
                     .BaudRate = 38400
+                    mnu38400.Checked = True
                 Case 19200
                     .BaudRate = 19200
+                    mnu19200.Checked = True
                 Case 9600
                     .BaudRate = 9600
+                    mnu9600.Checked = True
                 Case 4800
                     .BaudRate = 4800
+                    mnu4800.Checked = True
                 Case 1200
                     .BaudRate = 1200
+                    mnu1200.Checked = True
             End Select
             mnuBaud.Text = "Baud = " & baudRate
         End With

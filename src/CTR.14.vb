@@ -684,13 +684,13 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                     Try
                         inputFileStream = File.OpenText(.FileName)
                         ' The loop has no exit condition. It ends only when reading or adding a
-                        ' line throws, and the Catch then closes the file.
+                        ' line throws, and the Catch then closes the file if it was opened.
                         Do
                             stTemp = inputFileStream.ReadLine()
                             lstLog.Items.Add(stTemp)
                         Loop
                     Catch
-                        inputFileStream.Close()
+                        If Not inputFileStream Is Nothing Then inputFileStream.Close()
                     End Try
                     lstLog.ValueMember = ""
                 End If

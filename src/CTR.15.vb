@@ -178,6 +178,10 @@ ExitForNow:
 
 
                 Catch exc As Exception
+                    ' A row that cannot be read ends the load with the rows before it, and the
+                    ' file is released.
+                    If Not reader Is Nothing Then reader.Close()
+                    MsgBox(.FileName + " is not a valid CTR List file.", , "Invalid List File")
                 End Try
             End If
 
@@ -534,7 +538,13 @@ ExitNow:
 
 
             If .FileName.Length > 0 Then
-                writer = File.CreateText(.FileName)
+                ' A file that cannot be written leaves the list and its modified mark as they were.
+                Try
+                    writer = File.CreateText(.FileName)
+                Catch
+                    MsgBox("Failed to open " + .FileName, 0, "File Open Fail")
+                    GoTo SkipIt
+                End Try
                 ' This header starts with Name, which is what OpenListFile checks for on load.
                 writer.WriteLine("Name,RxFreq,RxMode,Shift,Offset,TnType,TnCode,Show,Notes")
                 For rowCnt = 0 To freqList.Rows.Count - 1

@@ -394,7 +394,7 @@ Send2TxrEnd:
                 lblListTnCode.Text = "Code:"
         End Select
     End Sub
-    Private Sub cboListToneType_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboToneType.GotFocus
+    Private Sub cboListToneType_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboListToneType.GotFocus
         DisableKeyPad()
         inpPanel.Enabled = False
     End Sub

@@ -128,7 +128,7 @@ Partial Public Class CTR
                             Case 1
                                 If cboHistory.SelectedIndex < cboHistory.Items.Count - 1 Then
                                     cboHistory.SelectedIndex += 1
-                                Else
+                                ElseIf cboHistory.Items.Count > 0 Then
                                     cboHistory.SelectedIndex = 0
                                 End If
                         End Select
@@ -183,8 +183,8 @@ Partial Public Class CTR
                                     wrapSearch = Not prioritySent
                                 Case -1
                                     ' Stepping back only searches down to row 1. From row 0 or 1,
-                                    ' the search runs from the last row down to the current row
-                                    ' instead.
+                                    ' or when that finds none, the search wraps from the last row
+                                    ' down to the current row.
                                     If grdList.CurrentRowIndex > 1 Then                                         'If not at top (allow first row being pri)
                                         For srchNum = grdList.CurrentRowIndex - 1 To 1 Step -1                  'Search in reverse
                                             strMemo = Convert.ToString(grdList.Item(srchNum, 1))                 'If Name col starts with "*"
@@ -195,8 +195,8 @@ Partial Public Class CTR
                                                 Exit For
                                             End If
                                         Next srchNum
-                                        wrapSearch = Not prioritySent
-                                    Else                                                                        'We are at the top
+                                    End If
+                                    If Not prioritySent Then                                                    'Wrap from the last row
                                         For srchNum = freqList.Rows.Count - 1 To grdList.CurrentRowIndex Step -1
                                             strMemo = Convert.ToString(grdList.Item(srchNum, 1))                 'If Name col starts with "*"
                                             If InStr(strMemo, "*") = 1 Then                                     'it is a priority
@@ -209,8 +209,8 @@ Partial Public Class CTR
                                     End If                                                                      'End fo check
                             End Select
 
-                            ' The wrap search takes the lowest-numbered priority row from 0 up to
-                            ' and including the current row.
+                            ' The forward wrap search takes the lowest-numbered priority row from 0
+                            ' up to and including the current row.
                             If wrapSearch Then                                                                  'Continue from the top
                                 For srchNum = 0 To grdList.CurrentRowIndex
                                     strMemo = Convert.ToString(grdList.Item(srchNum, 1))
@@ -360,8 +360,8 @@ Partial Public Class CTR
                     If btnCtrlScan.Text = "BECN" Then
                         ' The beacon label is split at its first space: the text before it becomes
                         ' the name, and the text from the space on becomes the notes.
-                        .Item(.CurrentRowIndex, 1) = Trim(Mid(lblName.Text, 1, InStr(lblName.Text, " ")))
-                        .Item(.CurrentRowIndex, 9) = Trim(Mid(lblName.Text, InStr(lblName.Text, " "), lblName.Text.Length))
+                        .Item(.CurrentRowIndex, 1) = Trim(Mid(lblName.Text, 1, InStr(lblName.Text & " ", " ")))
+                        .Item(.CurrentRowIndex, 9) = Trim(Mid(lblName.Text, InStr(lblName.Text & " ", " "), lblName.Text.Length))
                     End If
                     If txtFreqScroll.Visible Then
                         .Item(.CurrentRowIndex, 2) = txtFreqScroll.Text

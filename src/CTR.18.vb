@@ -22,7 +22,7 @@ Partial Public Class CTR
 		Dim utName As String
 		utcDate = Date.UtcNow
 		ubMin = utcDate.Minute
-		ubSec = Date.UtcNow.Second
+		ubSec = utcDate.Second
 		' bankStart is the minute modulo 3, picking which 6-slot third of the 18-slot cycle is
 		' running.
 		Select Case ubMin
@@ -247,7 +247,7 @@ Partial Public Class CTR
 		Else
 			inScanType = 0
 			mnuSMtrHold.Checked = False
-			mnuSMtr.Text = "Ignore S-Mtr>="
+			mnuSMtr.Text = "Ignore S-Mtr"
 			SetScanNote("Ignore Unsq && S-mtr")
 		End If
 		mnuUnSq.Text = "Ignore Unsquelch"
@@ -423,9 +423,9 @@ Partial Public Class CTR
 		txt = Trim(txt)
 
 		' Strips trailing zeros and dots while a dot remains. Example: "5.000.000" is spoken as
-		' "5" and "7.025000" as "7.025".
+		' "5" and "7.025000" as "7.025"; "10" keeps its zero.
 		Cnt = txt.Length
-		Do Until Cnt < 1
+		Do Until Cnt < 1 Or InStr(txt, ".") = 0
 			If Mid(txt, Cnt, 1) = "0" Or Mid(txt, Cnt, 1) = "." Then
 				txt = Mid(txt, 1, txt.Length - 1)
 				If InStr(txt, ".") = 0 Then

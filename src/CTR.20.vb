@@ -150,9 +150,10 @@ Partial Public Class CTR
                 If btnCtrlScan.Text = "BECN" Then
                     ' In beacon mode the label holds the call, a space, then text. The call is the
                     ' part before the first space and the rest goes to the notes. For example,
-                    ' "W6XYZ Grid CM97" gives call "W6XYZ" and notes "Grid CM97".
-                    .Item(.CurrentRowIndex, 1) = Trim(Mid(lblName.Text, 1, InStr(lblName.Text, " ")))
-                    .Item(.CurrentRowIndex, 9) = Trim(Mid(lblName.Text, InStr(lblName.Text, " "), lblName.Text.Length))
+                    ' "W6XYZ Grid CM97" gives call "W6XYZ" and notes "Grid CM97"; a label with no
+                    ' space is all call.
+                    .Item(.CurrentRowIndex, 1) = Trim(Mid(lblName.Text, 1, InStr(lblName.Text & " ", " ")))
+                    .Item(.CurrentRowIndex, 9) = Trim(Mid(lblName.Text, InStr(lblName.Text & " ", " "), lblName.Text.Length))
                 Else
                     If Mid(txtLogEditReturn.Text, 1, 8) = "SAVECTRL" Then
                         ' When started from the control tab's Log button, the stored DX call is
@@ -309,8 +310,8 @@ Partial Public Class CTR
     End Sub
 
     ''' <summary>
-    ''' Maps the radio's mode to the log mode. Anything not listed, including USB, LSB and an empty
-    ''' mode, is logged as SSB.
+    ''' Maps the radio's mode to the log mode. Narrow and wide AM and FM are logged as AM and FM.
+    ''' Anything not listed, including USB, LSB and an empty mode, is logged as SSB.
     ''' </summary>
     Private Sub GetLogMode(ByVal mode As String, ByRef logMode As String)
         'if multiple, choose the top printed
@@ -339,6 +340,10 @@ Partial Public Class CTR
                 ' Upper case is used only for matching, so the mode keeps its original casing
                 ' here.
                 logMode = mode
+            Case "AMN"
+                logMode = "AM"
+            Case "FMN", "FMW"
+                logMode = "FM"
             Case "PKT", "DIG"
                 logMode = "PKT"
             Case "RTTY", "RTTYR", "FSK", "FSKR"

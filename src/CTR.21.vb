@@ -68,8 +68,9 @@ Partial Public Class CTR
                     ' TRY TO READ FIRST RECORD OF DATA FILE
                     QSO_DATE_FMTD = FreeFILE.ReadLine
 
-                    ' The first line is read only to test that it is not empty. An empty file also
-                    ' fails here, because ReadLine returns Nothing and VB compares Nothing as "".
+                    ' The first line is tested to be not empty, then kept with the rest, as records
+                    ' may start on it. An empty file fails here, because ReadLine returns Nothing
+                    ' and VB compares Nothing as "".
                     If QSO_DATE_FMTD <> "" Then      ' VALID START
 
                         ' The grid stays hidden while rows are filled and is shown again after the
@@ -92,14 +93,15 @@ Partial Public Class CTR
                         NdxMax = -1
 
                         ' FORCE INITIAL READ
-                        strRead = FreeFILE.ReadToEnd
+                        strRead = QSO_DATE_FMTD & vbCrLf & FreeFILE.ReadToEnd
                         FreeFILE.Close()
-                        ' InStr and Mid are 1-based, so scanning starts at position 1.
+                        ' InStr and Mid are 1-based, so scanning starts at position 1, or just
+                        ' inside the <EOH> that ends a header, whose text holds no record.
                         ptr = 1
-                        ptr1 = 1
+                        ptr1 = InStr(1, strRead, "<EOH>", CompareMethod.Text) + 1
 
                         'GET TOKEN
-                        If strRead.Length > 0 Then
+                        If InStr(ptr1, strRead, "<") > 0 Then
 
 Top:
                             ' A blank or all-space regKey means unregistered. Once rows 0 to 2
@@ -288,8 +290,9 @@ Top:
                     End If
 
                 Catch ex As Exception
-                    ' Any open or read error ends the load quietly. The grid is still shown and
-                    ' the guard is still cleared below.
+                    ' Any open or read error ends the load with a message. The grid is still shown
+                    ' and the guard is still cleared below.
+                    MsgBox(.FileName & " is not a valid CTR Log file.", , "Invalid Log File")
                     Exit Try
                 End Try
             End If

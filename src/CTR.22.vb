@@ -188,9 +188,13 @@ ExitSub:
 
         ' Only spot lines over 37 characters are band-filtered. Columns 17-19 are read as whole
         ' megahertz, so a right-aligned "14025.0" gives " 14", which is 14. Other lines pass
-        ' through unfiltered.
+        ' through unfiltered, and so does a spot whose columns 17-19 hold no number.
         If strSendString.Length > 37 And InStr(UCase(strSendString), "DX DE") = 1 Then
-            k = Convert.ToInt32(Trim(Mid(strSendString, 17, 3))) 'get frequency
+            Try
+                k = Convert.ToInt32(Trim(Mid(strSendString, 17, 3))) 'get frequency
+            Catch
+                GoTo NoFilter
+            End Try
             If k < 2 And chkDX160.Checked = True Then GoTo NoFilter
             If k > 2 And k < 4 And chkDX80.Checked = True Then GoTo NoFilter
             If k = 5 And chkDX60.Checked = True Then GoTo NoFilter
@@ -285,7 +289,7 @@ GoodLineNbrErr:
                         Call Save2DXLog(" ", True)
                     End If
                 ElseIf tstStr = " " Then
-                    If GoodLine.Length > 1 AndAlso Not Mid(GoodLine, GoodLine.Length - 1, 2) = "  " Then
+                    If GoodLine.Length = 1 OrElse GoodLine.Length > 1 AndAlso Not Mid(GoodLine, GoodLine.Length - 1, 2) = "  " Then
                         GoodLine = GoodLine & " "
                     End If
                 Else

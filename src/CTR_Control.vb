@@ -298,7 +298,7 @@ Partial Public Class CTR
                                 blueName = Trim(txtBlueName.Text)
                                 If blueName.Length > 0 Then
                                     lblBlueProgress.Text = "Saving unit name = " & blueName
-                                    abp.Write("SN," & txtBlueName.Text & vbCr)
+                                    abp.Write("SN," & blueName & vbCr)
                                     abp.Purge(True, True)
                                     DelayTime(300)
                                 End If
@@ -327,6 +327,11 @@ Partial Public Class CTR
                                 ' No wait follows the reset here, unlike the BlueSMiRF branch.
                                 abp.Enabled = False
                                 abp = Nothing
+
+                            Case Else
+                                ' A type with no commands closes the port it opened; on-line the
+                                ' port stays with the radio.
+                                If Not chkOnLine.Checked Then .Enabled = False
 
                         End Select
 

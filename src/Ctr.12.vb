@@ -61,7 +61,7 @@ Partial Public Class CTR
                 inNewBand = 10
             Case 21000000 To 21449990
                 inNewBand = 11
-            Case 24890000 To 24999900
+            Case 24890000 To 24989990
                 inNewBand = 12
             Case 28000000 To 29699990
                 inNewBand = 13

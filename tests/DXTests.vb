@@ -82,6 +82,19 @@ Public Module DXTests
             Check(Shown(">> Telnet session closed"), "no closing line")
             Check(Cluster.Printed("K1ABC disconnected"), "the cluster saw no disconnect")
             Check(Not Rcvr.btnDXClstrTx.Enabled, "Tx is still offered after disconnect")
+
+            ' A cluster that gives a long spotter call moves the frequency out of columns 17-19.
+            Dim other As New TcpListener(Net.IPAddress.Loopback, 0)
+            other.Start()
+            Answers.Enqueue("127.0.0.1:" & CType(other.LocalEndpoint, Net.IPEndPoint).Port)
+            Rcvr.mnuDXClstrAddAdrs.PerformClick()
+            Rcvr.btnDXClstrConn.PerformClick()
+            Using client As TcpClient = other.AcceptTcpClient()
+                Dim spot() As Byte = Text.Encoding.ASCII.GetBytes("DX de W1AW/MOBILE: 14025.0  JA1ZZZ  CQ" & vbCrLf)
+                client.GetStream().Write(spot, 0, spot.Length)
+                Check(Shown("DX de W1AW/MOBILE:"), "a spot with a long spotter call: " & ListText())
+            End Using
+            other.Stop()
         Finally
             Disconnect()
             Cluster.Stop()

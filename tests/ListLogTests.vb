@@ -261,6 +261,9 @@ Public Module ListLogTests
             Rcvr.mnuLogAdd.PerformClick()
             CheckEqual("SSB|59|59|2|CQWW", String.Join("|", Rcvr.cboLogEditMode.Text, Rcvr.TxtLogEditRSTS.Text, Rcvr.txtLogEditRSTR.Text,
                        Rcvr.txtLogEditSTX.Text, Rcvr.txtLogEditCntstID.Text), "the second entry")
+            Rcvr.cboMode.SelectedIndex = 5
+            Rcvr.btnLogEditUpdate.PerformClick()
+            CheckEqual("FM", Rcvr.cboLogEditMode.Text, "the log mode of wide FM")
             Rcvr.txtLogEditCall.Text = "K2BB"
             Rcvr.btnLogEditOK.PerformClick()
             CheckEqual(",W1AW,K2BB", Column("logList", 1), "calls")
@@ -368,14 +371,25 @@ Public Module ListLogTests
             FileMenu(Rcvr.mnuOpenLog, adi)
             CheckEqual(shown(i), Column("logList", 0), formats(i).Text & " read back")
         Next
+        Rcvr.mnuLogEdit.PerformClick()
+        Rcvr.txtLogEditDate.Text = "20050307 14:05:09"
+        Rcvr.btnLogEditOK.PerformClick()
+        FileMenu(Rcvr.mnuSaveLog, TempFile("nodate.adi"))
+        Check(SawDialog("Unknown Date Format") And Rcvr.lblLogModified.Visible, "a save cut short by a date is not marked saved")
 
         Dim empty As String = TempFile("empty.adi")
         File.WriteAllText(empty, "header only")
+        Answers.Enqueue("Cancel")
+        Rcvr.mnuOpenLog.PerformClick()
+        Answers.Enqueue("No")
         FileMenu(Rcvr.mnuOpenLog, empty)
         Pump(300)
         CheckEqual(0, Rows("logList").Count, "entries of a log with none")
+        File.WriteAllText(empty, "<CALL:4>K5EE<EOR>" & vbCrLf & "<CALL:4>K6FF<EOR>")
+        FileMenu(Rcvr.mnuOpenLog, empty)
+        CheckEqual("K5EE,K6FF", Column("logList", 1), "a log with no header, records from its first line")
         Dim other As String = TempFile("other.adi")
-        File.WriteAllText(other, "another logger <eoh>" & vbCrLf & "<call:4>K1AA<gridsquare:4>FN31<qsl_rcvd:1>Y<iota:6>NA-001<eor>" & vbCrLf &
+        File.WriteAllText(other, "another logger" & vbCrLf & "<adif_ver:5>3.1.0 <eoh>" & vbCrLf & "<call:4>K1AA<gridsquare:4>FN31<qsl_rcvd:1>Y<iota:6>NA-001<eor>" & vbCrLf &
                           "<CALL:4>K2BB<IOTA:6>NA-002<SIG:3>WWF<A:1>1<B:1>2<EOR><CALL:4>K3CC<EOR><CALL:4>K4DD<EOR>")
         FileMenu(Rcvr.mnuOpenLog, other)
         CheckEqual("GRIDSQUARE,IOTA,SIG,A", String.Join(",", Rcvr.txtLogEditTag1.Text, Rcvr.txtLogEditTag2.Text, Rcvr.txtLogEditTag3.Text, Rcvr.txtLogEditTag4.Text), "user tags")
@@ -489,6 +503,9 @@ Public Module ListLogTests
             Rcvr.mnuClearHistory.PerformClick()
             Pump(600)
             Check(Rcvr.cboHistory.Items.Count = 0 And Not Rcvr.cboHistory.Visible, "Clear History: " & String.Join("|", Rcvr.cboHistory.Items.Cast(Of String)()))
+            Rcvr.cboScanType.SelectedIndex = Rcvr.inScanHistory
+            Rcvr.vscMem.Value = 1
+            CheckEqual(0, Rcvr.vscMem.Value, "a step forward through the empty history")
         Finally
             StopProgram()
             radio.Stop()

@@ -166,6 +166,9 @@ Public Module RadioTests
             Check(radio.Printed("RX K000070200000100"), "Use Mode keeps USB over the band plan's CW")
             Rcvr.cboFilter.SelectedIndex = 1
             Check(radio.Printed("RX K000070200000101"), "the 6k filter resends the frequency")
+            Tune("24.9995")
+            Check(radio.Printed("RX K00024999500"), "24.9995 MHz, above the 12 m band")
+            CheckEqual(1, Rcvr.cboBand.SelectedIndex, "the band of 24.9995 MHz")
             Rcvr.cboMode.SelectedIndex = 4
             Rcvr.cboToneType.SelectedIndex = 1
             Rcvr.cboTone.SelectedIndex = 10
