@@ -101,6 +101,8 @@ Public Module ListLogTests
         CheckEqual(0, Rcvr.tabCtrl.SelectedIndex, "tab after Save")
         CheckEqual("3|Twenty|  14.250.000|LSB|||||2.8|", Rows("freqList")(2), "the saved tuning")
 
+        FileMenu(Rcvr.mnuSaveList, "/proc/version")
+        Check(SawDialog("Failed to open") And Rcvr.boListModified, "a list file that cannot be written")
         Dim before As String = String.Join(";", Rows("freqList"))
         Dim saved As String = TempFile("saved.csv")
         FileMenu(Rcvr.mnuSaveList, saved)
