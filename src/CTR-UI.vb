@@ -37,7 +37,7 @@ Partial Public Class CTR
                 Try
                     saveStr = File.CreateText(.FileName)
                 Catch
-                    MsgBox("Failed to open " + .FileName, 0, "File Open Fail")
+                    MsgBox("Failed to open " & .FileName, 0, "File Open Fail")
                     Exit Sub
                 End Try
                 saveStr.WriteLine("" & stDefaultName & " " & stVersion & " Log File (ADIF v1.00 Format)")

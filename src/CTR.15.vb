@@ -178,8 +178,8 @@ ExitForNow:
 
 
                 Catch exc As Exception
-                    ' A row that cannot be read ends the load with the rows before it, and the
-                    ' file is released.
+                    ' A row that cannot be read ends the load there with a message, and the file
+                    ' is released.
                     If Not reader Is Nothing Then reader.Close()
                     MsgBox(.FileName + " is not a valid CTR List file.", , "Invalid List File")
                 End Try

@@ -276,11 +276,11 @@ Top:
                                 Loop
                             End If
 
-                            ' Have SaveAs switch to the new log file name; otherwise after SaveAs, subsequent File/Save saves to the log file name originally opened on startup
-                            stLogFileName = openFileDialog.FileName
-                            SaveIniFile()
-
                         End If
+
+                        ' Have SaveAs switch to the new log file name; otherwise after SaveAs, subsequent File/Save saves to the log file name originally opened on startup
+                        stLogFileName = openFileDialog.FileName
+                        SaveIniFile()
 
                     Else                                                ' INVALID FILE TYPE
                         MsgBox(.FileName & " is not a valid CTR Log file.", , "Invalid Log File")

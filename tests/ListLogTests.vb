@@ -387,6 +387,7 @@ Public Module ListLogTests
         FileMenu(Rcvr.mnuOpenLog, empty)
         Pump(300)
         CheckEqual(0, Rows("logList").Count, "entries of a log with none")
+        CheckEqual(empty, GetField("stLogFileName"), "the name that Save Log starts from")
         File.WriteAllText(empty, "<CALL:4>K5EE<EOR>" & vbCrLf & "<CALL:4>K6FF<EOR>")
         FileMenu(Rcvr.mnuOpenLog, empty)
         CheckEqual("K5EE,K6FF", Column("logList", 1), "a log with no header, records from its first line")
