@@ -9,7 +9,7 @@ Public Module DXTests
 
     Public Sub Run()
         Harness.Run("DX address and Tx-data lists are added, edited, deleted and kept in the ini file", AddressOf ListsKept)
-        Harness.Run("DX cluster: a refused address, then connect, login from the Tx box, disconnect", AddressOf ConnectLogIn)
+        Harness.Run("DX cluster: a refused address, then connect, login from the Tx box, disconnect; a long spotter call", AddressOf ConnectLogIn)
         Harness.Run("DX spots are wrapped, band-filtered, spaced, and the previous ones fetched", AddressOf SpotsAndFilter)
         Harness.Run("a picked DX spot names, notes and tunes; Scan follows new spots; Save to Log", AddressOf PickScanSave)
         Harness.Run("DX list: Clear, Save DX to Log appending while on, Load DX Log", AddressOf ClearSaveLoad)

@@ -6,16 +6,16 @@ Imports System.IO
 Public Module ListLogTests
 
     Public Sub Run()
-        Harness.Run("list: open a CSV, Add, Save the tuning, save as CSV and open it again", AddressOf ListJob)
+        Harness.Run("list: open a CSV, Add, Save the tuning, a file it cannot write, save as CSV and open it again", AddressOf ListJob)
         Harness.Run("list editor: Apply, commas, the header list, Cancel after Add and Save, Edit", AddressOf ListEditor)
         Harness.Run("list menus: demo limit, sorts, * marks, Track Selected, delete keeping one", AddressOf ListMenus)
         Harness.Run("list open: the header check, a list with no entry, the offset decimal, the demo limit", AddressOf ListOpen)
-        Harness.Run("log: the Log button, Log-Options Add, save as ADIF, New Log, open it again", AddressOf LogJob)
+        Harness.Run("log: the Log button, Log-Options Add, wide FM, save as ADIF, New Log, open it again", AddressOf LogJob)
         Harness.Run("log editor: the bar, Apply, Now, QSL, user tags, Cancel, demo limit, delete, a tapped cell on open", AddressOf LogEditor)
-        Harness.Run("ADIF: the four date formats, a log with no entry, unknown tags, the demo limit on open", AddressOf LogAdif)
+        Harness.Run("ADIF: the four date formats, a date it cannot save, a log with no entry, records on the first line, header fields, unknown tags, the demo limit on open", AddressOf LogAdif)
         Harness.Run("settings: options, About, Lock, Use Mode, key pad, Icom, COM, baud, kept at restart", AddressOf SettingsJob)
         Harness.Run("key pad settings out of range are refused", AddressOf SettingsRanges)
-        Harness.Run("history: tunes enter it, a pick tunes the radio, it is kept, Clear History", AddressOf History)
+        Harness.Run("history: tunes enter it, a pick tunes the radio, it is kept, Clear History, a step through none", AddressOf History)
         Harness.Run("Exit asks to save list and log; Cancel keeps the program and its edits", AddressOf ExitPrompts)
     End Sub
 

@@ -11,7 +11,7 @@ Public Module RadioTests
         Harness.Run("host mode goes on-line, initialises the radio, shows its S-meter and turns it off", AddressOf HostModeOnLine)
         Harness.Run("the serial line goes on-line through the COM and baud menus; a missing port stays off-line", AddressOf SerialOnLine)
         Harness.Run("status: squelch, centre meter in FM, DTMF digits, and a wait with no reply ending", AddressOf Status)
-        Harness.Run("tuning by key pad, spin bars, slider, band, VFO, mode, filter, tone, band plan and list", AddressOf Tuning)
+        Harness.Run("tuning by key pad, spin bars, slider, band, VFO, mode, filter, above 12 m, tone, band plan and list", AddressOf Tuning)
         Harness.Run("the button bar recalls a frequency and is set through the key pad", AddressOf ButtonBar)
         Harness.Run("the Levels tab sends each slider and switch", AddressOf Levels)
         Harness.Run("Bluetooth: Save writes the adapter's commands and a BlueRadios port gets its rate", AddressOf Bluetooth)
