@@ -6,7 +6,6 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
-Imports System.Threading
 
 Module Program
     Private Radio As New Radio()
@@ -86,25 +85,32 @@ Module Program
         End SyncLock
         Stream = client.GetStream()
         Alive = True
-        Dim ticker As New Thread(AddressOf Tick)
-        ticker.IsBackground = True
-        ticker.Start()
 
         Dim buf(1023) As Byte
         Dim cmd As New StringBuilder()
+        Dim ticks As Integer = 0, due As Integer = Environment.TickCount + 100
         Try
             Do While Alive
-                Dim n As Integer = Stream.Read(buf, 0, buf.Length)
-                If n <= 0 Then Exit Do
-                For j As Integer = 0 To n - 1
-                    Dim ch As Char = ChrW(buf(j))
-                    If ch = ControlChars.Cr OrElse ch = ControlChars.Lf Then
-                        If cmd.Length > 0 Then Command(cmd.ToString())
-                        cmd.Clear()
-                    Else
-                        cmd.Append(ch)
-                    End If
-                Next
+                ' Commands that have come in are handled before the next records go out, as the
+                ' radio reads its input before it reports: records sent after a K0 are for the new
+                ' channel.
+                If client.Client.Poll(Math.Max(0, due - Environment.TickCount) * 1000, SelectMode.SelectRead) Then
+                    Dim n As Integer = Stream.Read(buf, 0, buf.Length)
+                    If n <= 0 Then Exit Do
+                    For j As Integer = 0 To n - 1
+                        Dim ch As Char = ChrW(buf(j))
+                        If ch = ControlChars.Cr OrElse ch = ControlChars.Lf Then
+                            If cmd.Length > 0 Then Command(cmd.ToString())
+                            cmd.Clear()
+                        Else
+                            cmd.Append(ch)
+                        End If
+                    Next
+                Else
+                    ticks += 1
+                    Tick(ticks)
+                    due = Environment.TickCount + 100
+                End If
             Loop
         Catch ex As IOException
         Catch ex As SocketException
@@ -112,7 +118,6 @@ Module Program
         End Try
 
         Alive = False
-        ticker.Join()
         client.Close()
         Log("client disconnected")
     End Sub
@@ -125,18 +130,13 @@ Module Program
     End Sub
 
     ''' <summary>Every 100 ms: status records while reporting is on; every 200 ms: a scope sweep while the scope is on.</summary>
-    Private Sub Tick()
-        Dim n As Integer = 0
-        Do While Alive
-            Thread.Sleep(100)
-            n += 1
-            SyncLock Radio
-                Dim text As String = ""
-                If Radio.Reporting Then text = Radio.StatusRecords()
-                If Radio.ScopeOn AndAlso n Mod 2 = 0 Then text &= Radio.Sweep()
-                Send(text)
-            End SyncLock
-        Loop
+    Private Sub Tick(ByVal n As Integer)
+        SyncLock Radio
+            Dim text As String = ""
+            If Radio.Reporting Then text = Radio.StatusRecords()
+            If Radio.ScopeOn AndAlso n Mod 2 = 0 Then text &= Radio.Sweep()
+            Send(text)
+        End SyncLock
     End Sub
 
     ''' <summary>Called under the Radio lock; a failed write ends the connection.</summary>
