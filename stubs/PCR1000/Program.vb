@@ -80,9 +80,7 @@ Module Program
     ''' <summary>One connection: lines end at CR or LF, whatever chunks the bytes arrive in.</summary>
     Private Sub Serve(ByVal client As TcpClient)
         Log("client connected " & client.Client.RemoteEndPoint.ToString())
-        SyncLock Radio
-            Radio.Reset()
-        End SyncLock
+        Radio.Reset()
         Stream = client.GetStream()
         Alive = True
 
@@ -124,22 +122,18 @@ Module Program
 
     Private Sub Command(ByVal cmd As String)
         Log("RX " & cmd)
-        SyncLock Radio
-            Send(Radio.Handle(cmd))
-        End SyncLock
+        Send(Radio.Handle(cmd))
     End Sub
 
     ''' <summary>Every 100 ms: status records while reporting is on; every 200 ms: a scope sweep while the scope is on.</summary>
     Private Sub Tick(ByVal n As Integer)
-        SyncLock Radio
-            Dim text As String = ""
-            If Radio.Reporting Then text = Radio.StatusRecords()
-            If Radio.ScopeOn AndAlso n Mod 2 = 0 Then text &= Radio.Sweep()
-            Send(text)
-        End SyncLock
+        Dim text As String = ""
+        If Radio.Reporting Then text = Radio.StatusRecords()
+        If Radio.ScopeOn AndAlso n Mod 2 = 0 Then text &= Radio.Sweep()
+        Send(text)
     End Sub
 
-    ''' <summary>Called under the Radio lock; a failed write ends the connection.</summary>
+    ''' <summary>A failed write ends the connection.</summary>
     Private Sub Send(ByVal text As String)
         If text.Length = 0 OrElse Not Alive Then Return
         Dim bytes() As Byte = Encoding.ASCII.GetBytes(text)
