@@ -10,7 +10,7 @@ Partial Public Class CTR
     ''' <summary>
     ''' True while the controls are usable; ProcessLock switches it.
     ''' </summary>
-    Private blLocked As Boolean = True
+    Private blUnlocked As Boolean = True
 
 #Region "UI Controls - Core"
 
@@ -351,66 +351,65 @@ closeSaveFile:
 
     Private Sub ProcessLock()
         With btnLock
-            ' The button text shows the action a click will take. Clicking "Lock" sets blLocked
-            ' False, which disables every control below. blLocked is True when the controls are
-            ' usable.
+            ' The button text shows the action a click will take. Clicking "Lock" sets blUnlocked
+            ' False, which disables every control below.
             If .Text = "Lock" Then
-                blLocked = False
+                blUnlocked = False
                 .Text = "Unlock"
                 .BackColor = Color.Red
                 .ForeColor = Color.White
             Else
-                blLocked = True
+                blUnlocked = True
                 .Text = "Lock"
                 .BackColor = Color.LightGreen
                 .ForeColor = Color.Black
             End If
         End With
 
-        btnVFO.Enabled = blLocked                 'vfoA/vfoB button
-        btnAB.Enabled = blLocked                  'A=>B button
-        btnCtrlSave.Enabled = blLocked            'ctrl Save button
-        btnCtrlEdit.Enabled = blLocked            'ctrl CB-Cnts button
-        btnCtrlLog.Enabled = blLocked             'ctrl log button
-        vscBand.Enabled = blLocked                'band up/dn
-        txtFreq.Enabled = blLocked                'main freq box
-        txtFreqScroll.Enabled = blLocked          'bandscope vfo data
-        vscMem.Enabled = blLocked                 'mem up/dn
-        cboBand.Enabled = blLocked                'band select
-        hscCoarse.Enabled = blLocked              'coarse frequency
-        chkBandSpread.Enabled = blLocked        'band spread switch
-        vsc1m.Enabled = blLocked
-        vsc100k.Enabled = blLocked
-        vsc10k.Enabled = blLocked
-        vsc1000.Enabled = blLocked
-        vsc100.Enabled = blLocked
-        vsc10.Enabled = blLocked
+        btnVFO.Enabled = blUnlocked                 'vfoA/vfoB button
+        btnAB.Enabled = blUnlocked                  'A=>B button
+        btnCtrlSave.Enabled = blUnlocked            'ctrl Save button
+        btnCtrlEdit.Enabled = blUnlocked            'ctrl CB-Cnts button
+        btnCtrlLog.Enabled = blUnlocked             'ctrl log button
+        vscBand.Enabled = blUnlocked                'band up/dn
+        txtFreq.Enabled = blUnlocked                'main freq box
+        txtFreqScroll.Enabled = blUnlocked          'bandscope vfo data
+        vscMem.Enabled = blUnlocked                 'mem up/dn
+        cboBand.Enabled = blUnlocked                'band select
+        hscCoarse.Enabled = blUnlocked              'coarse frequency
+        chkBandSpread.Enabled = blUnlocked        'band spread switch
+        vsc1m.Enabled = blUnlocked
+        vsc100k.Enabled = blUnlocked
+        vsc10k.Enabled = blUnlocked
+        vsc1000.Enabled = blUnlocked
+        vsc100.Enabled = blUnlocked
+        vsc10.Enabled = blUnlocked
         ' cboMode is re-enabled only when chkUseCBOMode is checked, matching
         ' chkUseCBOMode_CheckStateChanged.
         If chkUseCBOMode.Checked = True Then
-            cboMode.Enabled = blLocked                 'disable mode change
+            cboMode.Enabled = blUnlocked                 'disable mode change
         End If
-        chkUseCBOMode.Enabled = blLocked
-        cboHistory.Enabled = blLocked                 'disable history changes
-        cboScanType.Enabled = blLocked         'scan type selection
-        cboSliderRes.Enabled = blLocked         'cursor speed selection
-        cboToneType.Enabled = blLocked         'tone control
-        cboTone.Enabled = blLocked         'tone control
-        cboDCS.Enabled = blLocked         'tone control
-        btnPlayWav.Enabled = blLocked           'play wav button
-        tabList.Enabled = blLocked                'spot screen
-        tabLog.Enabled = blLocked                    'log screen
-        tabDX.Enabled = blLocked         'dx- screen
-        chkOnLine.Enabled = blLocked           'Connect Button
+        chkUseCBOMode.Enabled = blUnlocked
+        cboHistory.Enabled = blUnlocked                 'disable history changes
+        cboScanType.Enabled = blUnlocked         'scan type selection
+        cboSliderRes.Enabled = blUnlocked         'cursor speed selection
+        cboToneType.Enabled = blUnlocked         'tone control
+        cboTone.Enabled = blUnlocked         'tone control
+        cboDCS.Enabled = blUnlocked         'tone control
+        btnPlayWav.Enabled = blUnlocked           'play wav button
+        tabList.Enabled = blUnlocked                'spot screen
+        tabLog.Enabled = blUnlocked                    'log screen
+        tabDX.Enabled = blUnlocked         'dx- screen
+        chkOnLine.Enabled = blUnlocked           'Connect Button
         ' The port box is changed only while offline. While connected it is left as it is.
-        If chkOnLine.Checked = False Then cboRadio.Enabled = blLocked                      'Port Select box
-        cboFilter.Enabled = blLocked              'Filter Select
-        prgVolume.Enabled = blLocked              'percent bars
-        prgSquelch.Enabled = blLocked             'percent bars
-        prgIFShift.Enabled = blLocked             'percent bars
-        prgDSP.Enabled = blLocked                 'percent bars
-        btnBtnBar.Enabled = blLocked              'tool bar button
-        picBtnBar.Enabled = blLocked                 'tool bar button
+        If chkOnLine.Checked = False Then cboRadio.Enabled = blUnlocked                      'Port Select box
+        cboFilter.Enabled = blUnlocked              'Filter Select
+        prgVolume.Enabled = blUnlocked              'percent bars
+        prgSquelch.Enabled = blUnlocked             'percent bars
+        prgIFShift.Enabled = blUnlocked             'percent bars
+        prgDSP.Enabled = blUnlocked                 'percent bars
+        btnBtnBar.Enabled = blUnlocked              'tool bar button
+        picBtnBar.Enabled = blUnlocked                 'tool bar button
     End Sub
 
 

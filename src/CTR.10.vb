@@ -1,9 +1,6 @@
 Partial Public Class CTR
     Inherits System.Windows.Forms.Form
 
-    Private h As Boolean
-    Private r As Boolean
-
     ''' <summary>
     ''' Only the PCR1000 branch fills stFreq and stMode. Every other radio and model reaches the
     ''' digit assembly below with whatever tmpFreq and the stFreqPart strings hold.
@@ -47,7 +44,7 @@ Partial Public Class CTR
 
         Try
             ' The first 6 characters must parse as a number. If they don't, every display and VFO
-            ' update is skipped, and only inInitialCall is reset.
+            ' update is skipped, and only boInitialCall is reset.
             Dim fq As Single = Convert.ToSingle(Mid(stFreq, 1, 6))
         Catch ex As Exception
             GoTo ExitFormat
@@ -149,7 +146,7 @@ NotFound:
                 End Select
                 vfoBandB = Me.cboBand.SelectedIndex
         End Select
-        If Me.chkUseCBOMode.Checked Or inInitialCall = True Then
+        If Me.chkUseCBOMode.Checked Or boInitialCall = True Then
             Me.cboBand.ValueMember = "FormatRxFreq"
             Select Case Me.cboRadio.SelectedIndex()
                 Case inYaesu
@@ -253,7 +250,7 @@ NotFound:
 ExitFormat:
         ' Both the normal path and a failed parse end here, so the initial-call flag is always
         ' cleared.
-        inInitialCall = False
+        boInitialCall = False
     End Sub
     Private Sub btn1_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         InsertChr("1")

@@ -137,7 +137,7 @@ InLineProblem:
                     mnuSMtrSet.Text = "S-Mtr>=" & inSMtrThreshold
                     ' The scan note is refreshed only for scan types 4, 5 and 6; other types just
                     ' keep the new threshold.
-                    Select Case inScanType
+                    Select Case inScanOnSignal
                         Case 4
                             mnuSMtr.Text = "Pause on S-Mtr>=" & inSMtrThreshold
                             Call SetScanNote(mnuSMtr.Text)

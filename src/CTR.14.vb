@@ -115,12 +115,12 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
 #Region " Scan Type (Version No) "
                             ' Uses inSMtrThreshold from setting 13, which must already have been
                             ' read. Values outside 1 to 6 leave both menus on their Ignore texts.
-                            Case 14 'Scan Type
+                            Case 14 'Scan On Signal
                                 mnuSMtr.Text = "Ignore S-Mtr"
                                 mnuUnSq.Text = "Ignore Unsquelch"
-                                inScanType = CInt(inputLine)
+                                inScanOnSignal = CInt(inputLine)
                                 lblNotes.Text = "Ignore Unsq && S-mtr"
-                                Select Case inScanType
+                                Select Case inScanOnSignal
                                     Case 1
                                         mnuUnSqPause.Checked = True
                                         mnuUnSq.Text = "Pause on Unsquelch"

@@ -12,15 +12,11 @@ Partial Public Class CTR
     Inherits System.Windows.Forms.Form
 
 
-    Private m_BusyFlag1 As Boolean
-
     Private m_BusyOpenListFile As Boolean
 
     Private m_BusySaveIniFile As Boolean
 
     Private m_BusySave2DXLog As Boolean
-
-    Private m_BusyFlag2 As Boolean
 
 
 
@@ -253,7 +249,7 @@ JustExit:
 
                     writer.WriteLine(Convert.ToString(inScanSpeed))
                     writer.WriteLine(Convert.ToString(inSMtrThreshold))
-                    writer.WriteLine(Convert.ToString(inScanType))
+                    writer.WriteLine(Convert.ToString(inScanOnSignal))
                     writer.WriteLine(Convert.ToString(inScanPause))
                     writer.WriteLine(Convert.ToString(inPollSpeed))
 

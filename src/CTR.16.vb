@@ -10,7 +10,7 @@ Partial Public Class CTR
     ''' <summary>
     ''' True while EditList runs, so the editor is not reloaded from inside itself.
     ''' </summary>
-    Private p As Boolean
+    Private m_BusyEditList As Boolean
 
     Private Sub SendList2Radio(ByVal source As String)
         '*****************************************************************************************************
@@ -234,8 +234,8 @@ Send2TxrEnd:
         editRow = grdList.CurrentRowIndex
         ' Guards against re-entry. Setting cboEditListHeader.Text below can raise
         ' SelectedIndexChanged, whose handler calls EditList again.
-        If p Then Exit Sub
-        p = True
+        If m_BusyEditList Then Exit Sub
+        m_BusyEditList = True
         '
         With pnlEditList
             .Top = 0
@@ -347,7 +347,7 @@ Send2TxrEnd:
             txtListName.Focus()
         End With
         ' Releases the re-entry guard.
-        p = False
+        m_BusyEditList = False
     End Sub
     Private Sub pnlEditList_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles pnlEditList.GotFocus
         ' Disable the keyboard.

@@ -7,7 +7,7 @@ Partial Public Class CTR
 	''' <summary>
 	''' The last beacon call spoken.
 	''' </summary>
-	Private strName As String = ""
+	Private stLastBeaconCall As String = ""
 
 #Region "Main Form Specific Code"
 
@@ -81,11 +81,11 @@ Partial Public Class CTR
 		' The call sign is the text before the first space; the label always has a space after the
 		' call.
 		utName = Mid(lblName.Text, 1, InStr(lblName.Text, " ") - 1)
-		' strName holds the last call spoken, so each beacon is announced once per slot rather
+		' stLastBeaconCall holds the last call spoken, so each beacon is announced once per slot rather
 		' than on every call.
-		If mnuAnnounceCall.Checked And utName <> strName Then
+		If mnuAnnounceCall.Checked And utName <> stLastBeaconCall Then
 			Call SayTxt(utName)
-			strName = utName
+			stLastBeaconCall = utName
 		End If
 
 		lblNotes.Text = "NCDXF/IARU BEACON " & bankStart & ":" & uSec10
@@ -152,12 +152,12 @@ Partial Public Class CTR
 	Private Sub mnuUnSqPause_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuUnSqPause.Click
 		lblNotes.Text = ""
 		If mnuUnSqPause.Checked = False Then
-			inScanType = 1
+			inScanOnSignal = 1
 			mnuUnSqPause.Checked = True
 			mnuUnSq.Text = "Pause on Unsquelch"
 			SetScanNote(mnuUnSq.Text)
 		Else
-			inScanType = 0
+			inScanOnSignal = 0
 			mnuUnSqPause.Checked = False
 			mnuUnSq.Text = "Ignore Unsquelch"
 			SetScanNote("Ignore Unsq && S-mtr")
@@ -174,12 +174,12 @@ Partial Public Class CTR
 	Private Sub mnuUnSqHold_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuUnSqHold.Click
 		lblNotes.Text = ""
 		If mnuUnSqHold.Checked = False Then
-			inScanType = 2
+			inScanOnSignal = 2
 			mnuUnSqHold.Checked = True
 			mnuUnSq.Text = "Hold on Unsquelch"
 			SetScanNote(mnuUnSq.Text)
 		Else
-			inScanType = 0
+			inScanOnSignal = 0
 			mnuUnSqHold.Checked = False
 			mnuUnSq.Text = "Ignore Unsquelch"
 			SetScanNote("Ignore Unsq && S-mtr")
@@ -196,12 +196,12 @@ Partial Public Class CTR
 	Private Sub mnuUnSqStop_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuUnSqStop.Click
 		lblNotes.Text = ""
 		If mnuUnSqStop.Checked = False Then
-			inScanType = 3
+			inScanOnSignal = 3
 			mnuUnSqStop.Checked = True
 			mnuUnSq.Text = "Stop on Unsquelch"
 			SetScanNote(mnuUnSq.Text)
 		Else
-			inScanType = 0
+			inScanOnSignal = 0
 			mnuUnSqStop.Checked = False
 			mnuUnSq.Text = "Ignore Unsquelch"
 			SetScanNote("Ignore Unsq && S-mtr")
@@ -218,12 +218,12 @@ Partial Public Class CTR
 	Private Sub mnuSMtrPause_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuSMtrPause.Click
 		lblNotes.Text = ""
 		If mnuSMtrPause.Checked = False Then
-			inScanType = 4
+			inScanOnSignal = 4
 			mnuSMtrPause.Checked = True
 			mnuSMtr.Text = "Pause on S-Mtr>=" & inSMtrThreshold
 			SetScanNote(mnuSMtr.Text)
 		Else
-			inScanType = 0
+			inScanOnSignal = 0
 			mnuSMtrPause.Checked = False
 			mnuSMtr.Text = "Ignore S-Mtr"
 			SetScanNote("Ignore Unsq && S-mtr")
@@ -240,12 +240,12 @@ Partial Public Class CTR
 	Private Sub mnuSMtrHold_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuSMtrHold.Click
 		lblNotes.Text = ""
 		If mnuSMtrHold.Checked = False Then
-			inScanType = 5
+			inScanOnSignal = 5
 			mnuSMtrHold.Checked = True
 			mnuSMtr.Text = "Hold on S-Mtr>=" & inSMtrThreshold
 			SetScanNote(mnuSMtr.Text)
 		Else
-			inScanType = 0
+			inScanOnSignal = 0
 			mnuSMtrHold.Checked = False
 			mnuSMtr.Text = "Ignore S-Mtr"
 			SetScanNote("Ignore Unsq && S-mtr")
@@ -262,12 +262,12 @@ Partial Public Class CTR
 	Private Sub mnuSMtrStop_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuSMtrStop.Click
 		lblNotes.Text = ""
 		If mnuSMtrStop.Checked = False Then
-			inScanType = 6
+			inScanOnSignal = 6
 			mnuSMtrStop.Checked = True
 			mnuSMtr.Text = "Stop on S-Mtr>=" & inSMtrThreshold
 			SetScanNote(mnuSMtr.Text)
 		Else
-			inScanType = 0
+			inScanOnSignal = 0
 			mnuSMtrStop.Checked = False
 			mnuSMtr.Text = "Ignore S-Mtr"
 			SetScanNote("Ignore Unsq && S-mtr")

@@ -16,9 +16,9 @@ Partial Public Class CTR
     ''' </summary>
     Public Class myMessageWindow
         Inherits MessageWindow
-        Private temp As CTR
-        Public Sub New(ByVal temp As CTR)
-            Me.temp = temp
+        Private mainForm As CTR
+        Public Sub New(ByVal mainForm As CTR)
+            Me.mainForm = mainForm
         End Sub
         Public Const WM_HOTKEY As Integer = &H312
         Protected Overrides Sub WndProc(ByRef msg As Microsoft.WindowsCE.Forms.Message)
@@ -26,7 +26,7 @@ Partial Public Class CTR
             Select Case msg.Msg
                 Case WM_HOTKEY
                     'Determine which key changed
-                    temp.ButtonPressed(msg.WParam.ToInt32)
+                    mainForm.ButtonPressed(msg.WParam.ToInt32)
                 Case Else
                     MyBase.WndProc(msg)
             End Select

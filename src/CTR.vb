@@ -498,12 +498,12 @@ Partial Public Class CTR
     Public inOldBand As Integer
     Public stRadioModel As String
     Public inTimeOutCntr As Integer
-    Public inInitialCall As Boolean
+    Public boInitialCall As Boolean
     Public boLogModified As Boolean
     Public boListModified As Boolean
     Public inDemoCntr As Integer
     Public inScanSpeed As Integer
-    Public inScanType As Integer
+    Public inScanOnSignal As Integer
     Public inScanPause As Integer
     Public inSMtrThreshold As Integer
     Public stEndTrigger As String

@@ -59,13 +59,12 @@ Partial Public Class CTR
         inOldBand = 0
         stRadioModel = ""
         inTimeOutCntr = 0
-        ' This is a Boolean flag despite its "in" prefix, and it starts True.
-        inInitialCall = True
+        boInitialCall = True
         boLogModified = False
         boListModified = False
         inDemoCntr = 0
         inScanSpeed = 0
-        inScanType = 0
+        inScanOnSignal = 0
         inScanPause = 0
         inSMtrThreshold = 0
         stEndTrigger = ""

@@ -10,10 +10,8 @@ Imports System.Media
 Partial Public Class CTR
     Inherits System.Windows.Forms.Form
 
-    Private j As Boolean
-    Private k As Boolean
-    Private c As String
-    Private m As Boolean
+    Private m_BusySetMode As Boolean
+    Private stLastFreqMode As String
 
 
 #Region "SetBandRange"
@@ -235,15 +233,15 @@ Partial Public Class CTR
 
     Private Sub ChkCBOHistory(ByVal freq As String)
         Dim stOldHistory(18) As String
-        ' Announcing only happens when the frequency or mode differs from the previous call. c is
-        ' updated even when announcing is off.
-        If Not freq & cboMode.Text = c And mnuAutoAnnounce.Checked Then
+        ' Announcing only happens when the frequency or mode differs from the previous call.
+        ' stLastFreqMode is updated even when announcing is off.
+        If Not freq & cboMode.Text = stLastFreqMode And mnuAutoAnnounce.Checked Then
 
             ChkBandPlan(freq)
             PlayFreqMode()
 
         End If
-        c = freq & cboMode.Text
+        stLastFreqMode = freq & cboMode.Text
 
         Dim inCntr1 As Integer
         For inCntr1 = 0 To cboHistory.Items.Count - 1
@@ -460,11 +458,11 @@ Partial Public Class CTR
         bytCommand = New Byte() {&H0, &H0, &H0, &H0, &H7}
         bytModeCmdPCR = New Byte() {&H4D, &H44, &H30, &H3B}
         bytModeRSP = New Byte() {&HFE, &HFE, inIcomAdrs, &HE0, &H6, &H0, &HFD}
-        ' j blocks nested calls of SetMode while one is already running.
-        If j = True Then
+        ' m_BusySetMode blocks nested calls of SetMode while one is already running.
+        If m_BusySetMode = True Then
             Exit Sub
         End If
-        j = True
+        m_BusySetMode = True
 
         If chkOnLine.Checked Then
             DisablePolling()
@@ -486,7 +484,7 @@ Partial Public Class CTR
 
             End Select
         End If
-        j = False
+        m_BusySetMode = False
 
     End Sub
 
@@ -890,7 +888,7 @@ Partial Public Class CTR
 
                 End Select
 
-                inInitialCall = True
+                boInitialCall = True
                 inTimeOutCntr = 0
 
                 ' Both timers run at half of inPollSpeed, for example 500 gives 250 ms. A timer
