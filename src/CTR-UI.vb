@@ -15,8 +15,8 @@ Partial Public Class CTR
 #Region "UI Controls - Core"
 
     Private Sub SaveLogFile()
-        Dim ndx, rowCnt, pwrLen As Integer
-        Dim strFieldData, strDate1, strDate2 As String
+        Dim ndx, rowCnt, hourNum As Integer
+        Dim strFieldData, strDate1, strTime As String
 
         Dim saveStr As System.IO.StreamWriter
         Dim yr, mo, dt As String 'used to store parsed components of date
@@ -153,15 +153,15 @@ Partial Public Class CTR
                                     ' so 2 PM gives 14 and 12 PM stays 12. 12 AM becomes 00, and
                                     ' an hour with neither letter is kept as a 24-hour value.
                                     If InStr(UCase(strFieldData), "P") > 0 Then 'use pm time scale to convert hours
-                                        pwrLen = Convert.ToInt32(hoursStr) + 12
-                                        If pwrLen = 24 Then 'if pm and noon time, keep as 12
+                                        hourNum = Convert.ToInt32(hoursStr) + 12
+                                        If hourNum = 24 Then 'if pm and noon time, keep as 12
                                             hoursStr = "12"
                                         Else
-                                            hoursStr = Convert.ToString(pwrLen)
+                                            hoursStr = Convert.ToString(hourNum)
                                         End If
                                     ElseIf InStr(UCase(strFieldData), "A") > 0 Then
-                                        pwrLen = Convert.ToInt32(hoursStr)
-                                        If pwrLen = 12 Then 'if am and midnight time, 12 converted to 00
+                                        hourNum = Convert.ToInt32(hoursStr)
+                                        If hourNum = 12 Then 'if am and midnight time, 12 converted to 00
                                             hoursStr = "00"
                                         End If
                                     End If 'condition hours format for leading zeroes
@@ -169,8 +169,8 @@ Partial Public Class CTR
                                     minsStr = Mid(strFieldData, delim1 + 1, 2)
                                     ' Minutes follow the first colon and seconds follow the last,
                                     ' so the example above writes <TIME_ON:6>140509.
-                                    strDate2 = hoursStr & minsStr & Mid(strFieldData, delim2 + 1, 2) 'seconds taken from list time
-                                    rowStr = rowStr & strDate2.Length & ">" & strDate2
+                                    strTime = hoursStr & minsStr & Mid(strFieldData, delim2 + 1, 2) 'seconds taken from list time
+                                    rowStr = rowStr & strTime.Length & ">" & strTime
                                 Case 1              'extract call sign from list
                                     rowStr = rowStr & "<CALL:" & strFieldData.Length & ">" & strFieldData
                                 Case 2              'extract 11 digit Frequency from list and shorten to 7 digits
@@ -469,13 +469,13 @@ closeSaveFile:
 
     Private Sub btnScanRangeOK_Click(sender As Object, e As EventArgs) Handles btnScanRangeOK.Click
         Dim inScanStart, inScanStop As Double
-        Dim tmp1 As String
-        tmp1 = txtScanStart.Text
-        UnformatFreq(tmp1)
-        inScanStart = Convert.ToInt64(tmp1)
-        tmp1 = txtScanEnd.Text
-        UnformatFreq(tmp1)
-        inScanStop = Convert.ToInt64(tmp1)
+        Dim stFreq As String
+        stFreq = txtScanStart.Text
+        UnformatFreq(stFreq)
+        inScanStart = Convert.ToInt64(stFreq)
+        stFreq = txtScanEnd.Text
+        UnformatFreq(stFreq)
+        inScanStop = Convert.ToInt64(stFreq)
         ' An end equal to the start is rejected. Convert.ToInt64 throws if the unformatted text is
         ' not numeric.
         If inScanStart < inScanStop Then

@@ -6,61 +6,61 @@ Imports System.Math
 Partial Public Class CTR : Inherits System.Windows.Forms.Form
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim NewFreq As String
+        Dim stEntry As String
         Dim TimeValue As SYSTEMTIME = New SYSTEMTIME
         Dim inpPos, inpRevPos As Integer
         Dim inpValue As Integer
 
-        NewFreq = txtFreqInput.Text
+        stEntry = txtFreqInput.Text
         Select Case UCase(txtKeyPadReturnType.Text)
             Case "TXTFREQ"
-                FormatFreq(NewFreq)
-                txtFreqScroll.Text = NewFreq
+                FormatFreq(stEntry)
+                txtFreqScroll.Text = stEntry
                 txtFreqScroll.Visible = True
                 ' Band spread is turned off before the band is chosen and the frequency sent, so
                 ' the slider reverts to whole-band tuning.
                 chkBandSpread.Checked = False
-                SelectBand(NewFreq)
-                TxFreq(NewFreq)
+                SelectBand(stEntry)
+                TxFreq(stEntry)
                 ' A manual tune ends BECN scan mode.
                 If btnCtrlScan.Text = "BECN" Then SetScanMode(False)
             Case "LISTRXFREQ" ' Receive Freq on List Page
-                FormatFreq(NewFreq)
-                txtListRxFreq.Text = NewFreq
+                FormatFreq(stEntry)
+                txtListRxFreq.Text = stEntry
             Case "LOGEDITFREQ" ' Receive Freq on Log Page
-                FormatFreq(NewFreq)
-                txtLogEditFreq.Text = Trim(NewFreq)
+                FormatFreq(stEntry)
+                txtLogEditFreq.Text = Trim(stEntry)
             Case "LOGEDITPWR" ' Power on Log Page
-                If NewFreq <> "" Then
+                If stEntry <> "" Then
                     ' An entered value gets a " w" unit suffix; an empty entry clears the field.
-                    txtLogEditPwr.Text = NewFreq & " w"
+                    txtLogEditPwr.Text = stEntry & " w"
                 Else
                     txtLogEditPwr.Text = ""
                 End If
             Case "LOGEDITRSTS" ' RSTs on Log Page
-                txtLogEditRSTS.Text = NewFreq
+                txtLogEditRSTS.Text = stEntry
             Case "LOGEDITRSTR" ' RSTr on Log Page
-                txtLogEditRSTR.Text = NewFreq
+                txtLogEditRSTR.Text = stEntry
             Case "TXTSCANSTART" ' Scan Start Freq
-                FormatFreq(NewFreq)
-                txtScanStart.Text = NewFreq
+                FormatFreq(stEntry)
+                txtScanStart.Text = stEntry
             Case "TXTSCANEND" ' Scan End Freq
-                FormatFreq(NewFreq)
-                txtScanEnd.Text = NewFreq
+                FormatFreq(stEntry)
+                txtScanEnd.Text = stEntry
             Case "HOSTADRS" ' Enter Host Address
-                stHostAdrs = NewFreq
+                stHostAdrs = stEntry
                 mnuComPort.Text = "Host Adrs=" & stHostAdrs
                 mnuBaud.Text = "Host Port=" & stHostPort
                 mnuBaud.Enabled = True
                 boComMode = True
             Case "HOSTPORT" ' Enter Host Port
-                stHostPort = NewFreq
+                stHostPort = stEntry
                 mnuComPort.Text = "Host Adrs=" & stHostAdrs
                 mnuBaud.Text = "Host Port=" & stHostPort
                 mnuBaud.Enabled = True
                 boComMode = True
             Case "MNUSCANSPEED"
-                inpValue = Val(NewFreq)
+                inpValue = Val(stEntry)
                 If inpValue > 99 And inpValue < 32001 Then
                     mnuScanSpeed.Text = "Scan Speed=" & inpValue & " mS"
                     inScanSpeed = inpValue
@@ -76,7 +76,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                            "NOTE: Scan speeds below 400 mS may not work on all radios.", , "Invalid Scan Speed")
                 End If
             Case "MNUSCANPAUSE"
-                inpValue = Val(NewFreq)
+                inpValue = Val(stEntry)
                 If inpValue > 99 And inpValue < 32001 Then
                     inScanPause = inpValue
                     mnuScanPause.Text = "Scan Pause=" & inpValue & " mS"
@@ -84,7 +84,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                     MsgBox("You must enter pause value between 100 and 32000 milliseconds.", , "Scan Pause")
                 End If
             Case "MNUPOLLSPEED"
-                inpValue = Val(NewFreq)
+                inpValue = Val(stEntry)
                 If inpValue > 99 And inpValue < 32001 Then
                     mnuPollSpeed.Text = "Poll Speed=" & inpValue & " mS"
                     inPollSpeed = inpValue
@@ -99,20 +99,20 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                     ' Accepts H:MM or H:MM:SS. For "14:05:30" the colons are at 3 and 6 (6 = 3 +
                     ' 3) and the length is 8 = 6 + 2, so seconds are 30. For "14:05" there is one
                     ' colon at 3 and the length is 5 = 3 + 2, so seconds are 0.
-                    inpPos = InStr(NewFreq, ":")
-                    inpRevPos = InStrRev(NewFreq, ":")
+                    inpPos = InStr(stEntry, ":")
+                    inpRevPos = InStrRev(stEntry, ":")
                     ' The current value is read first so the date fields are kept and only hour,
                     ' minute and second are replaced.
                     GetSystemTime(TimeValue)
                     If inpPos > 1 Then
-                        TimeValue.wHour = Convert.ToUInt16(Mid(NewFreq, 1, inpPos - 1))
-                        If inpRevPos = inpPos + 3 Or (inpPos = inpRevPos And inpPos + 2 = NewFreq.Length) Then
-                            TimeValue.wMinute = Convert.ToUInt16(Mid(NewFreq, inpPos + 1, 2))
+                        TimeValue.wHour = Convert.ToUInt16(Mid(stEntry, 1, inpPos - 1))
+                        If inpRevPos = inpPos + 3 Or (inpPos = inpRevPos And inpPos + 2 = stEntry.Length) Then
+                            TimeValue.wMinute = Convert.ToUInt16(Mid(stEntry, inpPos + 1, 2))
                         Else
                             GoTo InLineProblem
                         End If
-                        If inpPos <> inpRevPos And inpRevPos + 2 = NewFreq.Length Then
-                            TimeValue.wSecond = Convert.ToUInt16(Mid(NewFreq, inpRevPos + 1, 2))
+                        If inpPos <> inpRevPos And inpRevPos + 2 = stEntry.Length Then
+                            TimeValue.wSecond = Convert.ToUInt16(Mid(stEntry, inpRevPos + 1, 2))
                         Else
                             TimeValue.wSecond = Convert.ToUInt16(0)
                         End If
@@ -127,9 +127,9 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                 ' format or a conversion exception.
                 Exit Select
 InLineProblem:
-                MsgBox("Unable to set the time to " & NewFreq, , "Time Error")
+                MsgBox("Unable to set the time to " & stEntry, , "Time Error")
             Case "MNUSMTRSET" ' Set Meter Threshold
-                inpValue = Val(NewFreq)
+                inpValue = Val(stEntry)
                 If inpValue < 1 Or inpValue > 255 Then
                     MsgBox("You must enter an S-Meter value between 1 and 255. Actual S-Meter range depends on the radio type.", , "Invalid S-Meter Threshold")
                 Else
@@ -150,26 +150,26 @@ InLineProblem:
                     End Select
                 End If
             Case "LOGEDITSTX"
-                txtLogEditSTX.Text = Convert.ToString(NewFreq)
+                txtLogEditSTX.Text = stEntry
             Case "LOGEDITSRX"
-                txtLogEditSRX.Text = Convert.ToString(NewFreq)
+                txtLogEditSRX.Text = stEntry
             Case "1-1", "2-1", "3-1", "4-1", "5-1", "6-1", "7-1", "8-1", "9-1", _
                  "10-1", "11-1", "12-1", "1-2", "2-2", "3-2", "4-2", "5-2", "6-2", _
                  "7-2", "8-2", "9-2", "10-2", "11-2", "12-2"
-                FormatFreq(NewFreq)
+                FormatFreq(stEntry)
                 ' A "-1" button tunes the radio and stores the frequency; a "-2" button only
                 ' stores it.
                 If InStr(txtKeyPadReturnType.Text, "-1") > 0 Then
-                    txtFreqScroll.Text = NewFreq
+                    txtFreqScroll.Text = stEntry
                     txtFreqScroll.Visible = True
                     chkBandSpread.Checked = False
-                    SelectBand(NewFreq)
-                    TxFreq(NewFreq)
+                    SelectBand(stEntry)
+                    TxFreq(stEntry)
                     If btnCtrlScan.Text = "BECN" Then SetScanMode(False)
                 End If
                 ' The button number before the dash becomes a zero-based index, e.g. "10-2" gives
                 ' index 9 in the freq, mode and tone arrays.
-                btnBarFreq(Convert.ToInt32(Mid(txtKeyPadReturnType.Text, 1, InStr(txtKeyPadReturnType.Text, "-") - 1)) - 1) = NewFreq
+                btnBarFreq(Convert.ToInt32(Mid(txtKeyPadReturnType.Text, 1, InStr(txtKeyPadReturnType.Text, "-") - 1)) - 1) = stEntry
                 btnBarMode(Convert.ToInt32(Mid(txtKeyPadReturnType.Text, 1, InStr(txtKeyPadReturnType.Text, "-") - 1)) - 1) = cboMode.Text
                 ' A blank " " is stored as the tone when no tone is shown or the first entry is
                 ' selected.
@@ -184,14 +184,14 @@ InLineProblem:
     End Sub
 
     Private Sub UnformatFreq(ByRef freq As String)
-        Dim itemp As String
+        Dim stChr As String
         Dim temp As String
         Dim i As Integer
 
         ' Keeps only digits, e.g. "14.250.000" becomes "14250000".
         For i = 1 To freq.Length
-            itemp = Mid(freq, i, 1)
-            Select Case itemp
+            stChr = Mid(freq, i, 1)
+            Select Case stChr
                 Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
                     temp = temp & Mid(freq, i, 1)
             End Select
@@ -474,7 +474,7 @@ InLineProblem:
         Dim newFreq As String
         Dim temp As String
         Dim newFreqHz As String
-        Dim start, tfreq, band, newFreqValue As Long
+        Dim start, tfreq, bandTop, newFreqValue As Long
 
         If txtFreqScroll.Visible = False Then
             ' Reads the digit groups at positions 1-4, 6-8 and 10-12 of the display, e.g. "
@@ -489,8 +489,8 @@ InLineProblem:
         ' frequency is left unchanged.
         If newFreqValue < 10000 Then Exit Sub
         start = Convert.ToInt64(bandLow(cboBand.SelectedIndex))
-        band = Convert.ToInt64(bandLow(cboBand.SelectedIndex)) + Convert.ToInt64(bandSpan(cboBand.SelectedIndex))
-        If newFreqValue < start Or newFreqValue > band Then Exit Sub
+        bandTop = Convert.ToInt64(bandLow(cboBand.SelectedIndex)) + Convert.ToInt64(bandSpan(cboBand.SelectedIndex))
+        If newFreqValue < start Or newFreqValue > bandTop Then Exit Sub
         newFreqHz = Convert.ToString(newFreqValue)
         ' Rebuilds the dotted display form from the digit count, e.g. 7150000 becomes "7.150.000"
         ' and 12345 becomes "0.012.345".

@@ -496,22 +496,22 @@ exit_sub:
 		Dim strTemp As String
 		Dim strMsg As String
 
-		Dim blnUnableToFind As Boolean
+		Dim blnConnectError As Boolean
 		Static bInProgress As Boolean
 
 		Dim strName As String
-		Dim CodePoint() As String
-		Dim code As Integer
+		Dim strAddress() As String
+		Dim inLine As Integer
 		Dim callsign As String
 		Dim startPoint As Integer
 		Dim endPoint As Integer
 		Dim TrashEnd As String
-		Dim TrashBegin As String
+		Dim strStartMark As String
 		Dim Recording As String
-		ReDim CodePoint(3)
+		ReDim strAddress(3)
 
 		callsign = UCase(stDXCall)
-		TrashBegin = "MAILING("
+		strStartMark = "MAILING("
 		Recording = "<TR><TD>"
 		TrashEnd = "</TD></TR>"
 
@@ -529,7 +529,7 @@ exit_sub:
 			Dim webRequest As System.Net.WebRequest
 			Dim responseStream As System.IO.Stream
 			Dim webResponse As System.Net.HttpWebResponse
-			Dim call_back As String
+			Dim strCallInfo As String
 
 			webRequest = System.Net.WebRequest.Create(strTemp)
 			CType(webRequest, Net.HttpWebRequest).UserAgent = "Mozilla/4.0 (compatible; MSIE 5.0; Windows NT 5.1)"
@@ -551,10 +551,10 @@ exit_sub:
 
 			streamReader.Close()
 			webResponse.Close()
-			blnUnableToFind = False
-			' blnUnableToFind = True reports a connection error; False reports that the call
+			blnConnectError = False
+			' blnConnectError = True reports a connection error; False reports that the call
 			' was not found.
-			If strMsg = "" Then blnUnableToFind = True : GoTo error_404
+			If strMsg = "" Then blnConnectError = True : GoTo error_404
 			If InStr(strMsg, callsign) = 0 Then
 				GoTo error_404
 			ElseIf InStr(strMsg, "NOT IN OUR DATABASE") > 0 Then
@@ -562,13 +562,13 @@ exit_sub:
 			ElseIf InStr(strMsg, "PRODUCED NO RESULTS") > 0 Then
 				GoTo error_404
 			Else
-				If InStr(strMsg, TrashBegin) > 0 Then
-					startPoint = InStr(strMsg, TrashBegin)
+				If InStr(strMsg, strStartMark) > 0 Then
+					startPoint = InStr(strMsg, strStartMark)
 					' Search from the "MAILING(" marker. The slice ends two characters before
 					' "<P STYLE=", e.g. start 100, end 180 -> Mid(…, 100, 79) covers 100..178.
 					endPoint = InStr(startPoint, strMsg, "<P STYLE=")
 					' If no "<P STYLE=" follows, control leaves this If and falls into
-					' error_404 with blnUnableToFind False, reported as not found.
+					' error_404 with blnConnectError False, reported as not found.
 					If endPoint > 0 Then
 						strMsg = Mid(strMsg, startPoint, endPoint - 1 - startPoint)
 						strMsg = Mid(strMsg, InStr(strMsg, ">") + 1, strMsg.Length)
@@ -583,67 +583,67 @@ exit_sub:
 						Do While InStr(strMsg, "</B>") > 0
 							strMsg = Mid(strMsg, 1, InStr(strMsg, "</B>") - 1) & Mid(strMsg, InStr(strMsg, "</B>") + 4, strMsg.Length)
 						Loop
-						call_back = strMsg
+						strCallInfo = strMsg
 						' The text before the first LF is skipped. The next LF-separated
-						' segment becomes strName and the following ones fill CodePoint(1..3);
-						' CodePoint(0) is never used. The loop stops after three address lines
+						' segment becomes strName and the following ones fill strAddress(1..3);
+						' strAddress(0) is never used. The loop stops after three address lines
 						' or at the last segment.
 						startPoint = InStr(strMsg, vbLf) + 1
-						code = 0
+						inLine = 0
 						Do
 							endPoint = InStr(startPoint + 1, strMsg, vbLf)
 							If endPoint > startPoint Then
-								If code = 0 Then
+								If inLine = 0 Then
 									strName = Trim(Mid(strMsg, startPoint, endPoint - startPoint))
 
 								Else
-									CodePoint(code) = Trim(Mid(strMsg, startPoint, endPoint - startPoint))
+									strAddress(inLine) = Trim(Mid(strMsg, startPoint, endPoint - startPoint))
 								End If
 							Else
-								If code = 0 Then
+								If inLine = 0 Then
 									strName = Trim(Mid(strMsg, startPoint, strMsg.Length))
 								Else
-									CodePoint(code) = Trim(Mid(strMsg, startPoint, strMsg.Length))
+									strAddress(inLine) = Trim(Mid(strMsg, startPoint, strMsg.Length))
 								End If
 								Exit Do
 							End If
 							startPoint = endPoint + 1
-							code = code + 1
-						Loop While code <= 3
-						For code = 1 To 3
+							inLine = inLine + 1
+						Loop While inLine <= 3
+						For inLine = 1 To 3
 							strTemp = ""
-							If CodePoint(code) <> "" Then
-								For startPoint = 1 To CodePoint(code).Length
+							If strAddress(inLine) <> "" Then
+								For startPoint = 1 To strAddress(inLine).Length
 									' Keeps CR and printable characters (code above 31); LF,
 									' tabs and other control characters are dropped.
-									If Mid(CodePoint(code), startPoint, 1) = vbCr Or Asc(Mid(CodePoint(code), startPoint, 1)) > 31 Then
-										strTemp = strTemp & Mid(CodePoint(code), startPoint, 1)
+									If Mid(strAddress(inLine), startPoint, 1) = vbCr Or Asc(Mid(strAddress(inLine), startPoint, 1)) > 31 Then
+										strTemp = strTemp & Mid(strAddress(inLine), startPoint, 1)
 									End If
 								Next startPoint
-								CodePoint(code) = Trim(strTemp)
+								strAddress(inLine) = Trim(strTemp)
 							End If
-						Next code
+						Next inLine
 
 						If mnuDXAutoCallLookup.Checked = False Or pnlEditLog.Visible Then
-							strTemp = call_back & vbCr & "<<<Provided by QRZ.com>>>"
-							MsgBox(strTemp, , "Lookup " & CStr(callsign))
+							strTemp = strCallInfo & vbCr & "<<<Provided by QRZ.com>>>"
+							MsgBox(strTemp, , "Lookup " & callsign)
 							If pnlEditLog.Visible Then
-								Dim blnAsk As MsgBoxResult
-								blnAsk = MsgBoxResult.Yes
+								Dim msgRtn As MsgBoxResult
+								msgRtn = MsgBoxResult.Yes
 								' Ask before overwriting only when either field has non-blank
 								' text.
 								If Not (Trim(txtLogEditName.Text) = "") Or Not (Trim(txtLogEditQTH.Text) = "") Then
-									blnAsk = MsgBox("Overwrite existing Name and QTH data in the Log Edit window?", MsgBoxStyle.YesNo, "Save to Log")
+									msgRtn = MsgBox("Overwrite existing Name and QTH data in the Log Edit window?", MsgBoxStyle.YesNo, "Save to Log")
 								End If
-								If blnAsk = MsgBoxResult.Yes Then
+								If msgRtn = MsgBoxResult.Yes Then
 									txtLogEditName.Text = strName
 									strTemp = ""
-									For code = 1 To 3
+									For inLine = 1 To 3
 										' Address lines are joined with two spaces, then
 										' trailing spaces are trimmed, e.g. "A", "B", "" -> "A
 										' B".
-										strTemp = strTemp & CodePoint(code) & "  "
-									Next code
+										strTemp = strTemp & strAddress(inLine) & "  "
+									Next inLine
 									strTemp = Trim(strTemp)
 									txtLogEditQTH.Text = strTemp
 									tabLogEdit.SelectedTab = tabLogEditQTH
@@ -652,7 +652,7 @@ exit_sub:
 								End If
 							End If
 						Else
-							lblCallName.Text = call_back & " [via QRZ.com]"
+							lblCallName.Text = strCallInfo & " [via QRZ.com]"
 						End If
 						' Skips error_404 so a successful lookup shows no error.
 						GoTo exit_sub
@@ -660,13 +660,13 @@ exit_sub:
 				Else
 					' A page without "MAILING(" is reported as a connection error, not as not
 					' found.
-					blnUnableToFind = True
+					blnConnectError = True
 					GoTo error_404
 				End If
 
 			End If
 		Catch
-			blnUnableToFind = True
+			blnConnectError = True
 			GoTo error_404
 		End Try
 
@@ -674,13 +674,13 @@ exit_sub:
 ' Also reached by falling through; it then continues into exit_sub, which resets the guard flag.
 error_404:
 		If mnuDXAutoCallLookup.Checked = False Or pnlEditLog.Visible Then
-			If blnUnableToFind = False Then
-				MsgBox("Unable to find " & CStr(callsign) & " on QRZ.com", , "Not found")
+			If blnConnectError = False Then
+				MsgBox("Unable to find " & callsign & " on QRZ.com", , "Not found")
 			Else
 				MsgBox("Error connecting to QRZ.com to lookup " & CStr(callsign) & "." & vbCr & vbCr & _
 				 "Please check your network connection.", , "Connect error")
 			End If
-		ElseIf blnUnableToFind = False Then
+		ElseIf blnConnectError = False Then
 			lblCallName.Text = "Unable to find " & callsign
 		Else
 			lblCallName.Text = "Unable to connect to QRZ.com. Please check your network connection."

@@ -26,17 +26,17 @@ Partial Public Class CTR
         If m_BusyOpenListFile Then Exit Sub
         m_BusyOpenListFile = True
 
-        Dim boTest As Boolean
-        ' When ChkFilesModified sets boTest, the load is abandoned before any file is touched.
-        ChkFilesModified(boTest)
-        If boTest Then
+        Dim boCancel As Boolean
+        ' When ChkFilesModified sets boCancel, the load is abandoned before any file is touched.
+        ChkFilesModified(boCancel)
+        If boCancel Then
             GoTo JustExit
         End If
 
         Dim inItem As Integer
-        Dim newFreq As String
+        Dim stField As String
         Dim inCommaPos As Integer
-        Dim inRowPntr As Integer
+        Dim inFieldStart As Integer
 
 
         With openFileDialog
@@ -87,20 +87,20 @@ Partial Public Class CTR
                             ' At end of file ReadLine returns Nothing, which Trim turns into an
                             ' empty string. The loop therefore ends at the first blank line or at
                             ' end of file, whichever comes first.
-                            newFreq = reader.ReadLine
+                            stField = reader.ReadLine
                             row = ""
                             Dim inPos As Integer
                             ' Every double quote is dropped before splitting, so quotes do not
                             ' protect commas. "A,B" in a field still splits into two columns.
-                            If InStr(newFreq, ControlChars.Quote) > 0 Then
-                                For inPos = 1 To newFreq.Length
-                                    Dim outFreq As String = Mid(newFreq, inPos, 1)
-                                    If outFreq <> ControlChars.Quote Then
-                                        row += outFreq
+                            If InStr(stField, ControlChars.Quote) > 0 Then
+                                For inPos = 1 To stField.Length
+                                    Dim stChar As String = Mid(stField, inPos, 1)
+                                    If stChar <> ControlChars.Quote Then
+                                        row += stChar
                                     End If
                                 Next
                             Else
-                                row = newFreq
+                                row = stField
                             End If
 
 
@@ -121,23 +121,23 @@ Partial Public Class CTR
                                 ' SaveListFile never writes it out.
                                 .Item(rowcnt, 0) = rowcnt + 1
 
-                                inRowPntr = 1
+                                inFieldStart = 1
                                 ' Exactly nine fields go into grid columns 1 to 9. Missing
                                 ' trailing fields become empty strings, and anything past the
                                 ' ninth comma is ignored. For example, "Test,146.520,FM" fills
                                 ' columns 1 to 3 and leaves 4 to 9 empty.
                                 For inPos = 1 To 9
-                                    inCommaPos = InStr(inRowPntr, row, ",")
+                                    inCommaPos = InStr(inFieldStart, row, ",")
                                     If inCommaPos < 1 Then
                                         inCommaPos = row.Length + 1
                                     End If
-                                    If inRowPntr < inCommaPos Then
-                                        newFreq = Trim(Mid(row, inRowPntr, inCommaPos - inRowPntr))
-                                        If newFreq = "," Then
-                                            newFreq = ""
+                                    If inFieldStart < inCommaPos Then
+                                        stField = Trim(Mid(row, inFieldStart, inCommaPos - inFieldStart))
+                                        If stField = "," Then
+                                            stField = ""
                                         End If
                                     Else
-                                        newFreq = ""
+                                        stField = ""
                                     End If
 
                                     ' In the header SaveListFile writes, column 2 is RxFreq and
@@ -145,17 +145,17 @@ Partial Public Class CTR
                                     ' and ChkDecimalFormat before being stored.
                                     Select Case inItem
                                         Case 2
-                                            FormatFreq(newFreq)
+                                            FormatFreq(stField)
 
                                         Case 5
-                                            ChkDecimalFormat(newFreq)
+                                            ChkDecimalFormat(stField)
 
                                     End Select
 
 
-                                    .Item(rowcnt, inItem) = newFreq
+                                    .Item(rowcnt, inItem) = stField
                                     inItem = inItem + 1
-                                    inRowPntr = inCommaPos + 1
+                                    inFieldStart = inCommaPos + 1
                                 Next
                             End With
 

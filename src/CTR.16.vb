@@ -28,7 +28,7 @@ Partial Public Class CTR
         '******************************************************************************************************
         '
         Dim selRow As Integer
-        Dim slValue As Byte
+        Dim bytMode As Byte
         Dim stFreq As String
         Dim stMode As String
         Dim stTone As String
@@ -105,7 +105,7 @@ Partial Public Class CTR
                 If stMode <> "" Then
                     ' &HFF means no mode code was found. Only a value below it is sent, so other
                     ' radios, other models and unknown modes still get the frequency but no mode.
-                    slValue = &HFF ' Set to bogus value.
+                    bytMode = &HFF ' Set to bogus value.
                     Select Case cboRadio.SelectedIndex
                         Case inYaesu
                             Select Case cboModel.SelectedIndex
@@ -123,23 +123,23 @@ Partial Public Class CTR
                                 ' Set the mode.
                                 Select Case stMode
                                     Case "LSB"
-                                        slValue = 0
+                                        bytMode = 0
                                     Case "USB"
-                                        slValue = 1
+                                        bytMode = 1
                                     Case "AM"
-                                        slValue = 2
+                                        bytMode = 2
                                     Case "CW"
-                                        slValue = 3
+                                        bytMode = 3
                                     Case "FM"
-                                        slValue = 4
+                                        bytMode = 4
                                     Case "FMW"
-                                        slValue = 5
+                                        bytMode = 5
                                 End Select
                                 ' The filter is carried over only for the PCR1000.
                                 cboFilter.Text = stFilter
                             End If
                     End Select
-                    If slValue < &HFF Then
+                    If bytMode < &HFF Then
                         Dim stTempFreq As String
                         Try
                             stTempFreq = Trim(Mid(stFreq, 1, InStr(stFreq, ".") - 1))
@@ -147,7 +147,7 @@ Partial Public Class CTR
                         End Try
                         ' The mode goes out before the frequency. The pause spaces it from the
                         ' TxFreq command that follows.
-                        SetMode(slValue, stFreq)
+                        SetMode(bytMode, stFreq)
                         DelayTime(50)
                     End If
                 End If
@@ -450,10 +450,10 @@ Send2TxrEnd:
         ' mnuListDel_Click: Delete currently selected row from the memory list.
         '******************************************************************************************************
         '
-        Dim boFlag As MsgBoxResult
+        Dim msgRtn As MsgBoxResult
         Dim tempRow As DataRow
         Dim X As Integer
-        Dim iFlag As Integer
+        Dim inRow As Integer
         '
         If freqList.Rows.Count < 2 Then
             MsgBox("The list must contain at least one entry.", MsgBoxStyle.OKOnly, "List")
@@ -463,8 +463,8 @@ Send2TxrEnd:
         X = grdList.CurrentRowIndex
         '
         Try
-            boFlag = MsgBox("Are you sure you want to delete Memory #" & (grdList.CurrentRowIndex + 1) & "?", MsgBoxStyle.YesNo, "Delete Row")
-            If boFlag = vbYes Then
+            msgRtn = MsgBox("Are you sure you want to delete Memory #" & (grdList.CurrentRowIndex + 1) & "?", MsgBoxStyle.YesNo, "Delete Row")
+            If msgRtn = vbYes Then
                 With freqList.Rows
                     tempRow = .Item(grdList.CurrentRowIndex)
                     .Remove(tempRow)
@@ -473,9 +473,9 @@ Send2TxrEnd:
                     grdList.Visible = False
                     '
                     ' Renumber the list.
-                    For iFlag = 0 To freqList.Rows.Count - 1
+                    For inRow = 0 To freqList.Rows.Count - 1
                         ' Numbers are 1-based and contiguous after the removal.
-                        grdList.Item(iFlag, 0) = iFlag + 1
+                        grdList.Item(inRow, 0) = inRow + 1
                     Next
                     '
                     grdList.Visible = True
@@ -609,14 +609,14 @@ Send2TxrEnd:
         EditList()
     End Sub
     Private Sub btnListEditApply_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnListEditApply.Click
-        Dim myStr As String
+        Dim stEditReturn As String
         '
-        myStr = txtEditReturn.Text
+        stEditReturn = txtEditReturn.Text
         ' UpdateGrdList runs with an empty return code. The code is then restored so a later Ok or
         ' Cancel still sees it.
         txtEditReturn.Text = ""
         UpdateGrdList()
-        txtEditReturn.Text = myStr
+        txtEditReturn.Text = stEditReturn
     End Sub
     Private Sub btnListEditOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnListEditOk.Click
         '******************************************************************************************************

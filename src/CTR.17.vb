@@ -6,7 +6,7 @@ Partial Public Class CTR
     ''' modified.
     ''' </summary>
     Private Sub UpdateGrdList()
-        Dim temp, currentMode, updt As String
+        Dim temp, currentMode, stToneType As String
         Dim row As Integer
         Dim fld As System.Windows.Forms.TextBox
 
@@ -40,14 +40,14 @@ Partial Public Class CTR
         grdList(row, 4) = ""
         grdList(row, 5) = ""
 
-        updt = UCase(cboListToneType.Text)
+        stToneType = UCase(cboListToneType.Text)
         ' The tone type is compared without regard to case. Only T-ENCODE and T-ENC/DEC keep a
         ' tone, only DCS keeps a DCS code, and every other type blanks both columns.
-        If updt = "T-ENCODE" Or updt = "T-ENC/DEC" Then
+        If stToneType = "T-ENCODE" Or stToneType = "T-ENC/DEC" Then
             grdList(row, 6) = cboListToneType.Text
             grdList(row, 7) = cboListTone.Text
         Else
-            If updt = "DCS" Then
+            If stToneType = "DCS" Then
                 grdList(row, 6) = cboListToneType.Text
                 grdList(row, 7) = cboListDCS.Text
             Else
@@ -79,14 +79,14 @@ Partial Public Class CTR
     End Sub
 
     Private Sub vscMem_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles vscMem.ValueChanged
-        ' displayOFF stops this handler from running again while it changes the scroll bar, coarse
+        ' boStepping stops this handler from running again while it changes the scroll bar, coarse
         ' tuning or selections itself, including the reset of vscMem.Value to 0 at the end.
-        Static displayOFF As Boolean
+        Static boStepping As Boolean
 
-        If displayOFF Then
+        If boStepping Then
         Else
 
-            displayOFF = True
+            boStepping = True
 
             Dim prioritySent As Boolean = False
 
@@ -239,9 +239,9 @@ Partial Public Class CTR
                 EnableTmrPoll()
             End If
             ' Putting the bar back to 0 makes it act as a spin control, so each click arrives as
-            ' exactly +1 or -1. The change this raises is ignored because displayOFF is still set.
+            ' exactly +1 or -1. The change this raises is ignored because boStepping is still set.
             vscMem.Value = 0
-            displayOFF = False
+            boStepping = False
         End If
 
     End Sub
@@ -658,22 +658,22 @@ Partial Public Class CTR
                         Dim endHzRng As Double
                         Dim beginHzRng As Double
                         Dim currHzRng As Double
-                        Dim txtRng As String
+                        Dim stRng As String
 
-                        txtRng = CStr(txtScanEnd.Text)
-                        UnformatFreq(txtRng)
-                        endHzRng = Convert.ToInt64(txtRng)
-                        txtRng = CStr(txtScanStart.Text)            'Check on Current Freq Disp within Range
-                        UnformatFreq(txtRng)
-                        beginHzRng = Convert.ToInt64(txtRng)
+                        stRng = txtScanEnd.Text
+                        UnformatFreq(stRng)
+                        endHzRng = Convert.ToInt64(stRng)
+                        stRng = txtScanStart.Text            'Check on Current Freq Disp within Range
+                        UnformatFreq(stRng)
+                        beginHzRng = Convert.ToInt64(stRng)
 
                         If txtFreqScroll.Visible Then
-                            txtRng = txtFreqScroll.Text
+                            stRng = txtFreqScroll.Text
                         Else
-                            txtRng = txtFreq.Text
+                            stRng = txtFreq.Text
                         End If
-                        UnformatFreq(txtRng)
-                        currHzRng = Convert.ToInt64(txtRng)
+                        UnformatFreq(stRng)
+                        currHzRng = Convert.ToInt64(stRng)
 
                         If currHzRng < beginHzRng Or currHzRng > endHzRng Then
                             txtFreqScroll.Visible = False       'Use Coarse to Move Freq

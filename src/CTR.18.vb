@@ -293,10 +293,10 @@ Partial Public Class CTR
 	End Sub
 
 	Private Sub mnuNewList_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuNewList.Click
-		Dim xBool As Boolean
-		Call ChkFilesModified(xBool)
+		Dim boCancel As Boolean
+		Call ChkFilesModified(boCancel)
 		' A True result leaves the current list unchanged.
-		If xBool Then Exit Sub
+		If boCancel Then Exit Sub
 
 		grdList.Visible = False
 
@@ -330,9 +330,9 @@ Partial Public Class CTR
 	End Sub
 
 	Private Sub btnDXClstrClr_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDXClstrClr.Click
-		Dim cancel_Renamed As MsgBoxResult = MsgBox("Clear the DX Cluster Log?", MsgBoxStyle.YesNo, "Verify Clear Log")
+		Dim response As MsgBoxResult = MsgBox("Clear the DX Cluster Log?", MsgBoxStyle.YesNo, "Verify Clear Log")
 
-		If cancel_Renamed = MsgBoxResult.No Then Exit Sub
+		If response = MsgBoxResult.No Then Exit Sub
 
 		lstLog.Visible = False
 

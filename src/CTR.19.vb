@@ -251,7 +251,7 @@ BuffErr:
         ' match the BAND PLAN.
         ' Also the modes will not match the computed defaults this program uses IF
         ' the USER specifies the mode.  The inline code deals with this.
-        Dim sngFr As Double
+        Dim dblFr As Double
         Dim stMode As String
         ' The band plan is skipped when the user has chosen the mode, or when the radio is
         ' off-line.
@@ -260,10 +260,10 @@ BuffErr:
         ' Val keeps the text only up to two digits after the point, e.g. "14.2345" gives InStr 3,
         ' so Mid takes 5 characters, "14.23", giving 14.23. This truncation is why the ranges end
         ' in .x9 values.
-        sngFr = Val(Mid(freq, 1, InStr(freq, ".") + 2))
+        dblFr = Val(Mid(freq, 1, InStr(freq, ".") + 2))
         ' Cases are tested in order, and the first match wins. A frequency in none of the listed
         ' ranges falls to the two catch-alls: AM below 30 MHz, FM from 30 MHz up.
-        Select Case sngFr
+        Select Case dblFr
             Case 0.5 To 1.79
                 stMode = "AM"
             Case 1.8 To 1.84
@@ -492,13 +492,13 @@ BuffErr:
         Static boBusy As Boolean
         If boBusy = True Then Exit Sub
         boBusy = True
-        Dim inNull As Integer
+        Dim inRow As Integer
         ' A "SAVECTRL" return code edits the last table row. Any other code edits the row selected
         ' in the grid.
         If Mid(txtLogEditReturn.Text, 1, 8) <> "SAVECTRL" Then
-            inNull = grdLog.CurrentRowIndex
+            inRow = grdLog.CurrentRowIndex
         Else
-            inNull = logList.Rows.Count - 1
+            inRow = logList.Rows.Count - 1
         End If
         With pnlEditLog
             .Top = 19
@@ -514,37 +514,37 @@ BuffErr:
             With grdLog
                 ' Columns 0 to 20 are read by fixed position. The grid column order must match
                 ' these field assignments.
-                txtLogEditDate.Text = Convert.ToString(.Item(inNull, 0))
-                txtLogEditCall.Text = Convert.ToString(.Item(inNull, 1))
-                txtLogEditFreq.Text = Convert.ToString(.Item(inNull, 2))
-                cboLogEditMode.Text = Convert.ToString(.Item(inNull, 3))
-                txtLogEditPwr.Text = Convert.ToString(.Item(inNull, 4))
-                TxtLogEditRSTS.Text = Convert.ToString(.Item(inNull, 5))
-                txtLogEditRSTR.Text = Convert.ToString(.Item(inNull, 6))
-                txtLogEditName.Text = Convert.ToString(.Item(inNull, 7))
-                txtLogEditQTH.Text = Convert.ToString(.Item(inNull, 8))
-                txtLogEditNotes.Text = Convert.ToString(.Item(inNull, 9))
+                txtLogEditDate.Text = Convert.ToString(.Item(inRow, 0))
+                txtLogEditCall.Text = Convert.ToString(.Item(inRow, 1))
+                txtLogEditFreq.Text = Convert.ToString(.Item(inRow, 2))
+                cboLogEditMode.Text = Convert.ToString(.Item(inRow, 3))
+                txtLogEditPwr.Text = Convert.ToString(.Item(inRow, 4))
+                TxtLogEditRSTS.Text = Convert.ToString(.Item(inRow, 5))
+                txtLogEditRSTR.Text = Convert.ToString(.Item(inRow, 6))
+                txtLogEditName.Text = Convert.ToString(.Item(inRow, 7))
+                txtLogEditQTH.Text = Convert.ToString(.Item(inRow, 8))
+                txtLogEditNotes.Text = Convert.ToString(.Item(inRow, 9))
                 ' QSL flags are checked only when the cell reads "YES", in any letter case. Any
                 ' other value, or an empty cell, clears them.
-                If UCase(Convert.ToString(.Item(inNull, 10))) = "YES" Then
+                If UCase(Convert.ToString(.Item(inRow, 10))) = "YES" Then
                     chkQSLS.Checked = True
                 Else
                     chkQSLS.Checked = False
                 End If
-                If UCase(Convert.ToString(.Item(inNull, 11))) = "YES" Then
+                If UCase(Convert.ToString(.Item(inRow, 11))) = "YES" Then
                     chkQSLR.Checked = True
                 Else
                     chkQSLR.Checked = False
                 End If
-                cboLogEditBand.Text = Convert.ToString(.Item(inNull, 12))
-                txtLogEditOper.Text = Convert.ToString(.Item(inNull, 13))
-                txtLogEditCntstID.Text = Convert.ToString(.Item(inNull, 14))
-                txtLogEditSTX.Text = Convert.ToString(.Item(inNull, 15))
-                txtLogEditSRX.Text = Convert.ToString(.Item(inNull, 16))
-                txtLogEditResult1.Text = Convert.ToString(.Item(inNull, 17))
-                txtLogEditResult2.Text = Convert.ToString(.Item(inNull, 18))
-                txtLogEditResult3.Text = Convert.ToString(.Item(inNull, 19))
-                txtLogEditResult4.Text = Convert.ToString(.Item(inNull, 20))
+                cboLogEditBand.Text = Convert.ToString(.Item(inRow, 12))
+                txtLogEditOper.Text = Convert.ToString(.Item(inRow, 13))
+                txtLogEditCntstID.Text = Convert.ToString(.Item(inRow, 14))
+                txtLogEditSTX.Text = Convert.ToString(.Item(inRow, 15))
+                txtLogEditSRX.Text = Convert.ToString(.Item(inRow, 16))
+                txtLogEditResult1.Text = Convert.ToString(.Item(inRow, 17))
+                txtLogEditResult2.Text = Convert.ToString(.Item(inRow, 18))
+                txtLogEditResult3.Text = Convert.ToString(.Item(inRow, 19))
+                txtLogEditResult4.Text = Convert.ToString(.Item(inRow, 20))
                 ' The entry number is 1-based, e.g. grid row 4 of a 10-row table shows "Entry
                 ' 5/10".
                 lblLogEditEntryNum.Text = "Entry " & grdLog.CurrentRowIndex + 1 & "/" & logList.Rows.Count & "  "
@@ -582,10 +582,10 @@ BuffErr:
     End Sub
 
     Private Sub btnLogEditOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogEditOK.Click
-        Dim boTrap As Boolean
+        Dim boErr As Boolean
         ' As with Apply, the panel stays open when a duplicate tag is found.
-        Chk4DupUserTag(boTrap)
-        If boTrap = True Then Exit Sub
+        Chk4DupUserTag(boErr)
+        If boErr = True Then Exit Sub
         UpdateGrdLog()
         pnlEditLog.Visible = False
         ' The edit is over, so the Control tab's Log button adds the next entry.

@@ -11,26 +11,26 @@ Partial Public Class CTR
 
 
     Private Sub UpdateGrdLog()
-        Dim txtRow As Integer
+        Dim inRow As Integer
         Dim strReplace As String
 
 
         'This sub writes the edit boxes field values to the grd entry
-        txtRow = grdLog.CurrentRowIndex
+        inRow = grdLog.CurrentRowIndex
         ' CurrentRowIndex is -1 when no row is selected, so the edit is written to the first row.
-        If txtRow < 0 Then txtRow = 0
+        If inRow < 0 Then inRow = 0
 
         With grdLog
-            .Item(txtRow, 0) = Trim(txtLogEditDate.Text)
-            .Item(txtRow, 1) = Trim(txtLogEditCall.Text)
-            .Item(txtRow, 2) = Trim(txtLogEditFreq.Text)
-            .Item(txtRow, 3) = cboLogEditMode.Text
-            .Item(txtRow, 4) = Trim(txtLogEditPwr.Text)
+            .Item(inRow, 0) = Trim(txtLogEditDate.Text)
+            .Item(inRow, 1) = Trim(txtLogEditCall.Text)
+            .Item(inRow, 2) = Trim(txtLogEditFreq.Text)
+            .Item(inRow, 3) = cboLogEditMode.Text
+            .Item(inRow, 4) = Trim(txtLogEditPwr.Text)
             ' Remembered so the next new entry gets this power (see AddEntry2Log).
             stLastLogPower = Trim(txtLogEditPwr.Text)
-            .Item(txtRow, 5) = Trim(TxtLogEditRSTS.Text)
-            .Item(txtRow, 6) = Trim(txtLogEditRSTR.Text)
-            .Item(txtRow, 7) = Trim(txtLogEditName.Text)
+            .Item(inRow, 5) = Trim(TxtLogEditRSTS.Text)
+            .Item(inRow, 6) = Trim(txtLogEditRSTR.Text)
+            .Item(inRow, 7) = Trim(txtLogEditName.Text)
 
             ' Each pass replaces only the first comma and writes the result back into the edit
             ' box, so the loop ends once none remain. For example, "Main St, Apt 2" becomes "Main
@@ -40,7 +40,7 @@ Partial Public Class CTR
                 Mid(strReplace, InStr(txtLogEditQTH.Text, ","), 1) = "_"
                 txtLogEditQTH.Text = strReplace
             Loop
-            .Item(txtRow, 8) = Trim(txtLogEditQTH.Text)
+            .Item(inRow, 8) = Trim(txtLogEditQTH.Text)
 
             ' Notes get the same comma-to-underscore replacement as the QTH, so neither grid field
             ' ever holds a comma.
@@ -49,27 +49,27 @@ Partial Public Class CTR
                 Mid(strReplace, InStr(txtLogEditNotes.Text, ","), 1) = "_"
                 txtLogEditNotes.Text = strReplace
             Loop
-            .Item(txtRow, 9) = Trim(txtLogEditNotes.Text)
+            .Item(inRow, 9) = Trim(txtLogEditNotes.Text)
 
             If chkQSLS.Checked Then
-                .Item(txtRow, 10) = "Yes"
+                .Item(inRow, 10) = "Yes"
             Else
-                .Item(txtRow, 10) = "No"
+                .Item(inRow, 10) = "No"
             End If
             If chkQSLR.Checked Then
-                .Item(txtRow, 11) = "Yes"
+                .Item(inRow, 11) = "Yes"
             Else
-                .Item(txtRow, 11) = "No"
+                .Item(inRow, 11) = "No"
             End If
-            .Item(txtRow, 12) = Trim(cboLogEditBand.Text)
-            .Item(txtRow, 13) = Trim(txtLogEditOper.Text)
-            .Item(txtRow, 14) = Trim(txtLogEditCntstID.Text)
-            .Item(txtRow, 15) = Trim(txtLogEditSTX.Text)
-            .Item(txtRow, 16) = Trim(txtLogEditSRX.Text)
-            .Item(txtRow, 17) = Trim(txtLogEditResult1.Text)
-            .Item(txtRow, 18) = Trim(txtLogEditResult2.Text)
-            .Item(txtRow, 19) = Trim(txtLogEditResult3.Text)
-            .Item(txtRow, 20) = Trim(txtLogEditResult4.Text)
+            .Item(inRow, 12) = Trim(cboLogEditBand.Text)
+            .Item(inRow, 13) = Trim(txtLogEditOper.Text)
+            .Item(inRow, 14) = Trim(txtLogEditCntstID.Text)
+            .Item(inRow, 15) = Trim(txtLogEditSTX.Text)
+            .Item(inRow, 16) = Trim(txtLogEditSRX.Text)
+            .Item(inRow, 17) = Trim(txtLogEditResult1.Text)
+            .Item(inRow, 18) = Trim(txtLogEditResult2.Text)
+            .Item(inRow, 19) = Trim(txtLogEditResult3.Text)
+            .Item(inRow, 20) = Trim(txtLogEditResult4.Text)
         End With
         lblLogModified.Visible = True
         boLogModified = True
@@ -252,12 +252,12 @@ Partial Public Class CTR
     End Sub
 
     Private Sub btnLogEditCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogEditCancel.Click
-        Dim ddtFlag As Boolean
+        Dim boErr As Boolean
         'Check for duplicate tab DataText field
         '   handle error if field does not exist
-        Chk4DupUserTag(ddtFlag)
+        Chk4DupUserTag(boErr)
         ' A set flag stops Cancel before any row or tab changes.
-        If ddtFlag Then Exit Sub
+        If boErr Then Exit Sub
 
         Try
             'Bring the appropriate tab to front
@@ -426,30 +426,28 @@ Partial Public Class CTR
     End Sub
 
     Private Sub btnLogEditDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogEditDelete.Click
-        Dim ddtFlag As Boolean
+        Dim boErr As Boolean
         'Check for duplicate tab DataText field
-        Chk4DupUserTag(ddtFlag)
-        If ddtFlag Then Exit Sub
+        Chk4DupUserTag(boErr)
+        If boErr Then Exit Sub
 
         DeleteLogEntry()
     End Sub
 
     Private Sub DeleteLogEntry()
-        Dim rowDelete As DataRow
-        Dim logData As Microsoft.VisualBasic.MsgBoxResult
+        Dim response As Microsoft.VisualBasic.MsgBoxResult
         'Get row to delete from
 
         Dim rowTmp As Integer = grdLog.CurrentRowIndex
         Dim rowColl As DataRowCollection
 
         ' The entry is identified to the user by its date in column 0.
-        logData = MsgBox("Are you sure you want to delete the " & Convert.ToString(grdLog.Item(rowTmp, 0)) & " entry?", MsgBoxStyle.YesNo, "Delete Log Entry")
-        If logData = MsgBoxResult.Yes Then
+        response = MsgBox("Are you sure you want to delete the " & Convert.ToString(grdLog.Item(rowTmp, 0)) & " entry?", MsgBoxStyle.YesNo, "Delete Log Entry")
+        If response = MsgBoxResult.Yes Then
             rowColl = logList.Rows
             ' The grid never drops to zero rows. The only row is blanked instead.
             If rowColl.Count > 1 Then
-                rowDelete = rowColl(grdLog.CurrentRowIndex)
-                rowColl.Remove(rowDelete)
+                rowColl.Remove(rowColl(grdLog.CurrentRowIndex))
             Else
                 'If first and only line, clear entries
                 For intCntr As Integer = 0 To logList.Columns.Count - 1
@@ -484,11 +482,11 @@ Partial Public Class CTR
     End Sub
 
     Private Sub mnuNewLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewLog.Click
-        Dim chgChkBoxFlag As Boolean
+        Dim boCancel As Boolean
 
-        ChkFilesModified(chgChkBoxFlag)
+        ChkFilesModified(boCancel)
         ' A set flag cancels the new log and leaves the current one untouched.
-        If chgChkBoxFlag Then Exit Sub
+        If boCancel Then Exit Sub
 
         ' The grid is hidden while the table is rebuilt.
         grdLog.Visible = False

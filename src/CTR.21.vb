@@ -15,7 +15,7 @@ Partial Public Class CTR
         ' STATIC VARIABLES FOR INTRA-PROCEDURE LOGIC
         Static boNoRecurse As Boolean
 
-        Dim boFileReq As Boolean
+        Dim boCancel As Boolean
 
         ' Static guard so a second call made while a load is running returns at once. It is
         ' cleared on cancel and at the end.
@@ -23,10 +23,10 @@ Partial Public Class CTR
         boNoRecurse = True
 
 
-        ' ChkFilesModified sets boFileReq. When it comes back True the load is abandoned and
+        ' ChkFilesModified sets boCancel. When it comes back True the load is abandoned and
         ' nothing is changed.
-        Call ChkFilesModified(boFileReq)
-        If boFileReq Then
+        Call ChkFilesModified(boCancel)
+        If boCancel Then
             boNoRecurse = False
             Exit Sub
         End If
@@ -38,9 +38,9 @@ Partial Public Class CTR
 
         ' PTR IS A LOCATION POINTER WITHIN THE LOG DATA STRING (CURRENT LOCATION IN THE LOG FILE)
 
-        Dim strLogFileRecord As String
+        Dim stTag As String
         Dim LogValue As String
-        Dim TEMP As String
+        Dim stTagName As String
         Dim strRead As String
         Dim QSO_DATE As String
         Dim NdxMax As Integer
@@ -60,13 +60,13 @@ Partial Public Class CTR
 
             If .FileName.Length > 0 Then
 
-                ' *** OPEN THE FILE SELECTED -- WRITE resulting file handle to FreeFILE
+                ' *** OPEN THE FILE SELECTED -- WRITE resulting file handle to reader
                 Try
-                    Dim FreeFILE As System.IO.StreamReader
-                    FreeFILE = System.IO.File.OpenText(.FileName)
+                    Dim reader As System.IO.StreamReader
+                    reader = System.IO.File.OpenText(.FileName)
 
                     ' TRY TO READ FIRST RECORD OF DATA FILE
-                    QSO_DATE_FMTD = FreeFILE.ReadLine
+                    QSO_DATE_FMTD = reader.ReadLine
 
                     ' The first line is tested to be not empty, then kept with the rest, as records
                     ' may start on it. An empty file fails here, because ReadLine returns Nothing
@@ -93,8 +93,8 @@ Partial Public Class CTR
                         NdxMax = -1
 
                         ' FORCE INITIAL READ
-                        strRead = QSO_DATE_FMTD & vbCrLf & FreeFILE.ReadToEnd
-                        FreeFILE.Close()
+                        strRead = QSO_DATE_FMTD & vbCrLf & reader.ReadToEnd
+                        reader.Close()
                         ' InStr and Mid are 1-based, so scanning starts at position 1, or just
                         ' inside the <EOH> that ends a header, whose text holds no record.
                         ptr = 1
@@ -137,21 +137,21 @@ Top:
 
                                     ' Only the tag text is upper-cased, for example "<call:4>"
                                     ' gives "CALL:4". The value keeps its case.
-                                    strLogFileRecord = UCase(Mid(strRead, ptr, ptr1 - ptr))
-                                    If (InStr(strLogFileRecord, ":") > 0) Then
-                                        TEMP = Mid(strLogFileRecord, 1, InStr(strLogFileRecord, ":") - 1)
+                                    stTag = UCase(Mid(strRead, ptr, ptr1 - ptr))
+                                    If (InStr(stTag, ":") > 0) Then
+                                        stTagName = Mid(stTag, 1, InStr(stTag, ":") - 1)
                                         ' The value length is the number after the colon, read
                                         ' from up to 5 characters. "<CALL:4>W1AW" gives "W1AW".
                                         ' Val stops at the first non-digit, so a type suffix such
                                         ' as ":8:D" still gives 8.
-                                        LogValue = Mid(strRead, ptr1 + 1, CInt(Val(Mid(strLogFileRecord, InStr(strLogFileRecord, ":") + 1, 5))))
+                                        LogValue = Mid(strRead, ptr1 + 1, CInt(Val(Mid(stTag, InStr(stTag, ":") + 1, 5))))
                                     Else
-                                        TEMP = strLogFileRecord
+                                        stTagName = stTag
                                     End If
 
                                     ' Grid columns: 0 is date and time, 1 to 16 are the fixed tags
                                     ' below, and 17 to 20 are the four custom tags.
-                                    Select Case TEMP
+                                    Select Case stTagName
                                         Case "QSO_DATE"
                                             '=============================
                                             ' Prepares and formats the combination of QSO_DATE and TIME_ON
@@ -246,26 +246,26 @@ Top:
                                             ' Unknown tag names fill the four boxes in order of
                                             ' first appearance. A name already held needs nothing,
                                             ' and a fifth distinct name is not stored.
-                                            If TEMP = txtLogEditTag1.Text Or TEMP = txtLogEditTag2.Text Or TEMP = txtLogEditTag3.Text Or TEMP = txtLogEditTag4.Text Then
+                                            If stTagName = txtLogEditTag1.Text Or stTagName = txtLogEditTag2.Text Or stTagName = txtLogEditTag3.Text Or stTagName = txtLogEditTag4.Text Then
                                             ElseIf txtLogEditTag1.Text = "" Then
-                                                txtLogEditTag1.Text = TEMP
+                                                txtLogEditTag1.Text = stTagName
                                             ElseIf txtLogEditTag2.Text = "" Then
-                                                txtLogEditTag2.Text = TEMP
+                                                txtLogEditTag2.Text = stTagName
                                             ElseIf txtLogEditTag3.Text = "" Then
-                                                txtLogEditTag3.Text = TEMP
+                                                txtLogEditTag3.Text = stTagName
                                             ElseIf txtLogEditTag4.Text = "" Then
-                                                txtLogEditTag4.Text = TEMP
+                                                txtLogEditTag4.Text = stTagName
                                             End If
 
                                             ' The box that holds the name decides which custom
                                             ' column gets the value.
-                                            If TEMP = txtLogEditTag1.Text Then
+                                            If stTagName = txtLogEditTag1.Text Then
                                                 grdLog.Item(NdxMax, 17) = LogValue
-                                            ElseIf TEMP = txtLogEditTag2.Text Then
+                                            ElseIf stTagName = txtLogEditTag2.Text Then
                                                 grdLog.Item(NdxMax, 18) = LogValue
-                                            ElseIf TEMP = txtLogEditTag3.Text Then
+                                            ElseIf stTagName = txtLogEditTag3.Text Then
                                                 grdLog.Item(NdxMax, 19) = LogValue
-                                            ElseIf TEMP = txtLogEditTag4.Text Then
+                                            ElseIf stTagName = txtLogEditTag4.Text Then
                                                 grdLog.Item(NdxMax, 20) = LogValue
                                             End If
 
@@ -284,7 +284,7 @@ Top:
 
                     Else                                                ' INVALID FILE TYPE
                         MsgBox(.FileName & " is not a valid CTR Log file.", , "Invalid Log File")
-                        FreeFILE.Close()
+                        reader.Close()
 
 
                     End If

@@ -148,14 +148,13 @@ ExitSub:
         Dim asen As Encoding = Encoding.ASCII
         Dim ByteSourceText() As Byte = asen.GetBytes(txt)
         ' One call reads at most 256 bytes. Anything more stays in the socket for a later call.
-        Dim ByteSendString(255) As Byte
-        Dim strSendString As String = Nothing
+        Dim ByteRxString(255) As Byte
+        Dim strRxString As String = Nothing
         Const DXMSGLEN As Integer = 31
 
         Dim bytEOM() As Byte = New Byte() {13, 10}  'CR LF
         Dim k, rxed, cnt, DXChkPnt As Integer
-        Dim inChr, tstStr As String
-        Dim chkLen As Integer
+        Dim stChr, tstStr As String
 
         'chk registration
         If Trim(regKey) = "" And cntDXSpots >= 3 Then
@@ -182,16 +181,16 @@ ExitSub:
         lstLog.ValueMember = "DXSOCTXRX" 'provide method reference to socket calls
         ' When nothing is waiting, this returns at once without refreshing the list.
         If socDX.Available <= 0 Then GoTo SkipScan
-        k = socDX.Receive(ByteSendString, ByteSendString.Length, 0)
+        k = socDX.Receive(ByteRxString, ByteRxString.Length, 0)
         If k <= 0 Then GoTo SkipScan
-        strSendString = asen.GetString(ByteSendString, 0, k)
+        strRxString = asen.GetString(ByteRxString, 0, k)
 
         ' Only spot lines over 37 characters are band-filtered. Columns 17-19 are read as whole
         ' megahertz, so a right-aligned "14025.0" gives " 14", which is 14. Other lines pass
         ' through unfiltered, and so does a spot whose columns 17-19 hold no number.
-        If strSendString.Length > 37 And InStr(UCase(strSendString), "DX DE") = 1 Then
+        If strRxString.Length > 37 And InStr(UCase(strRxString), "DX DE") = 1 Then
             Try
-                k = Convert.ToInt32(Trim(Mid(strSendString, 17, 3))) 'get frequency
+                k = Convert.ToInt32(Trim(Mid(strRxString, 17, 3))) 'get frequency
             Catch
                 GoTo NoFilter
             End Try
@@ -216,21 +215,20 @@ ExitSub:
 NoFilter:
         ' Messages over 31 characters are split at CR/LF and wrapped every 31 characters. Shorter
         ' ones are joined into a single line, with CR/LF dropped.
-        If strSendString.Length > DXMSGLEN Then
+        If strRxString.Length > DXMSGLEN Then
             GoodLine = ""
             'alternate algorithm
-            chkLen = strSendString.Length - 1
-            For DXChkPnt = 0 To chkLen
+            For DXChkPnt = 0 To strRxString.Length - 1
 NextDXChkPnt:
                 For rxed = 1 To DXMSGLEN
                     ' At the end of the buffer, any partial line is flushed below as its own line.
-                    If DXChkPnt + rxed > strSendString.Length Then GoTo GoodLineNbrErr
-                    inChr = Mid(strSendString, DXChkPnt + rxed, 1)
-                    If inChr = vbCr OrElse inChr = vbLf Then
+                    If DXChkPnt + rxed > strRxString.Length Then GoTo FlushLine
+                    stChr = Mid(strRxString, DXChkPnt + rxed, 1)
+                    If stChr = vbCr OrElse stChr = vbLf Then
                         If GoodLine <> " " And Trim(GoodLine) <> "" Then
                             lstLog.Items.Add(GoodLine)
                             Call Save2DXLog(GoodLine, True)
-                            If Mid(strSendString, DXChkPnt + rxed, 1) = vbCr And mnuDXClstrAddWhiteSpace.Checked Then
+                            If Mid(strRxString, DXChkPnt + rxed, 1) = vbCr And mnuDXClstrAddWhiteSpace.Checked Then
                                 lstLog.Items.Add(" ")
                                 Call Save2DXLog(" ", True)
                             End If
@@ -241,20 +239,20 @@ NextDXChkPnt:
                         DXChkPnt = DXChkPnt + rxed
                         GoTo NextDXChkPnt
                     End If
-                    If inChr = " " Then
+                    If stChr = " " Then
                         Try
                             ' A space is kept unless the line already ends in two, so runs are
                             ' capped at two spaces. With fewer than two characters Mid throws, and
                             ' the catch keeps the space.
-                            If Mid(GoodLine, GoodLine.Length - 1, 2) <> "  " Then GoTo DiscChr
+                            If Mid(GoodLine, GoodLine.Length - 1, 2) <> "  " Then GoTo AddChr
                         Catch
-                            GoTo DiscChr
+                            GoTo AddChr
                         End Try
 
                         GoTo NextrxChk
                     End If
-DiscChr:
-                    GoodLine = GoodLine & Mid(strSendString, DXChkPnt + rxed, 1)
+AddChr:
+                    GoodLine = GoodLine & Mid(strRxString, DXChkPnt + rxed, 1)
                     If GoodLine.Length >= DXMSGLEN Then
                         If GoodLine <> " " And Trim(GoodLine) <> "" Then
                             lstLog.Items.Add(GoodLine)
@@ -273,7 +271,7 @@ NextrxChk:
                 ' That moves on exactly 31 characters.
                 DXChkPnt = DXChkPnt + rxed - 2
             Next DXChkPnt
-GoodLineNbrErr:
+FlushLine:
             If Trim(GoodLine) <> "" Then
                 lstLog.Items.Add(GoodLine)
                 Call Save2DXLog(GoodLine, True)
@@ -281,10 +279,10 @@ GoodLineNbrErr:
         Else
             GoodLine = ""
             'original algorithm
-            For k = 1 To strSendString.Length
-                tstStr = Mid(strSendString, k, 1)
+            For k = 1 To strRxString.Length
+                tstStr = Mid(strRxString, k, 1)
                 If tstStr = vbCr OrElse tstStr = vbLf Then
-                    If Mid(strSendString, k, 1) = vbCr And mnuDXClstrAddWhiteSpace.Checked Then
+                    If Mid(strRxString, k, 1) = vbCr And mnuDXClstrAddWhiteSpace.Checked Then
                         lstLog.Items.Add(" ")
                         Call Save2DXLog(" ", True)
                     End If
@@ -293,7 +291,7 @@ GoodLineNbrErr:
                         GoodLine = GoodLine & " "
                     End If
                 Else
-                    GoodLine = GoodLine & Mid(strSendString, k, 1)
+                    GoodLine = GoodLine & Mid(strRxString, k, 1)
                 End If
             Next k
             If GoodLine <> "" Then
@@ -377,13 +375,13 @@ SkipScan:
     End Sub
 
     Private Sub mnuDXClstrAddAdrs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrAddAdrs.Click
-        Dim inTxt As String
+        Dim stTxt As String
         inpPanel.Enabled = True
-        inTxt = InputBox("Add a new DX Cluster address...", "New Address")
+        stTxt = InputBox("Add a new DX Cluster address...", "New Address")
         ' InputBox returns an empty string on cancel, so nothing is added.
-        If inTxt.Length > 0 Then
+        If stTxt.Length > 0 Then
             Try
-                cboDXClstrAdrs.Items.Add(inTxt)
+                cboDXClstrAdrs.Items.Add(stTxt)
                 cboDXClstrAdrs.SelectedIndex = cboDXClstrAdrs.Items.Count - 1
             Catch
             End Try
@@ -391,20 +389,18 @@ SkipScan:
         inpPanel.Enabled = False
     End Sub
     Private Sub mnuDXClstrEditAdrs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrEditAdrs.Click
-        Dim duppw As String
-        Dim dupIdx As Integer
-        Dim inTxt As String
+        Dim selIdx As Integer
+        Dim stTxt As String
         inpPanel.Enabled = True
 
         ' With no entry selected, the index is -1. The assignment then throws, and the catch
         ' leaves the list unchanged.
-        duppw = Convert.ToString(cboDXClstrAdrs.SelectedItem)
-        dupIdx = cboDXClstrAdrs.SelectedIndex
-        inTxt = InputBox("Edit DX Cluster address...", "Edit Address", duppw)
-        If inTxt.Length > 0 Then
+        selIdx = cboDXClstrAdrs.SelectedIndex
+        stTxt = InputBox("Edit DX Cluster address...", "Edit Address", Convert.ToString(cboDXClstrAdrs.SelectedItem))
+        If stTxt.Length > 0 Then
             Try
-                cboDXClstrAdrs.Items.Item(cboDXClstrAdrs.SelectedIndex) = inTxt
-                cboDXClstrAdrs.SelectedIndex = dupIdx
+                cboDXClstrAdrs.Items.Item(cboDXClstrAdrs.SelectedIndex) = stTxt
+                cboDXClstrAdrs.SelectedIndex = selIdx
             Catch
             End Try
         End If
@@ -431,27 +427,27 @@ SkipScan:
         End If
     End Sub
     Private Sub mnuDXClstrAddTxData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrAddTxData.Click
-        Dim inTxt As String
+        Dim stTxt As String
         inpPanel.Enabled = True
-        inTxt = InputBox("Add new DX Cluster Tx data...", "New Tx Data")
-        If inTxt.Length > 0 Then
-            cboDXClstrTxData.Items.Add(inTxt)
+        stTxt = InputBox("Add new DX Cluster Tx data...", "New Tx Data")
+        If stTxt.Length > 0 Then
+            cboDXClstrTxData.Items.Add(stTxt)
             cboDXClstrTxData.SelectedIndex = cboDXClstrTxData.Items.Count - 1
         End If
         inpPanel.Enabled = False
     End Sub
     Private Sub mnuDXClstrEditTxData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrEditTxData.Click
-        Dim dupIdx As Integer = cboDXClstrTxData.SelectedIndex
-        Dim inTxt As String
+        Dim selIdx As Integer = cboDXClstrTxData.SelectedIndex
+        Dim stTxt As String
         ' With no entry selected there is nothing to edit.
-        If dupIdx < 0 Then Exit Sub
+        If selIdx < 0 Then Exit Sub
         inpPanel.Enabled = True
-        inTxt = InputBox("Edit DX Cluster Tx data...", "Edit Tx Data", Convert.ToString(cboDXClstrTxData.SelectedItem))
-        If inTxt.Length > 0 Then
-            cboDXClstrTxData.Items.Item(dupIdx) = inTxt
-            cboDXClstrTxData.SelectedIndex = dupIdx
+        stTxt = InputBox("Edit DX Cluster Tx data...", "Edit Tx Data", Convert.ToString(cboDXClstrTxData.SelectedItem))
+        If stTxt.Length > 0 Then
+            cboDXClstrTxData.Items.Item(selIdx) = stTxt
+            cboDXClstrTxData.SelectedIndex = selIdx
             ' The index is unchanged, so the Tx box is given the new text here.
-            txtDXClstrTxData.Text = inTxt
+            txtDXClstrTxData.Text = stTxt
         End If
         inpPanel.Enabled = False
     End Sub
@@ -594,7 +590,7 @@ SkipScan:
     End Sub
 
     Private Sub mnuDXClstrSave2Log_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrSave2Log.Click
-        Dim i As String = lstLog.ValueMember
+        Dim stValueMember As String = lstLog.ValueMember
 
         ' With the flag cleared, stepping the selection away and back fires the handler as a user
         ' pick. That sets the frequency and stDXCall before the entry is saved. From index 0 it
@@ -604,7 +600,7 @@ SkipScan:
         lstLog.SelectedIndex = lstLog.SelectedIndex - 1
         lstLog.SelectedIndex = lstLog.SelectedIndex + 1
 
-        lstLog.ValueMember = i 'turn on pending frequency rotation
+        lstLog.ValueMember = stValueMember 'turn on pending frequency rotation
 
         If Trim(stDXCall) <> "" Then
             If mnuDXAutoCallLookup.Checked Then

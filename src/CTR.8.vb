@@ -11,17 +11,16 @@ Partial Public Class CTR
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim strPath, strDir As String
         Dim testLic As New License()
-        Dim U1 As New DataGridTextBoxColumn
-        Dim U2 As New DataGridTextBoxColumn
-        Dim U3 As New DataGridTextBoxColumn
-        Dim U4 As New DataGridTextBoxColumn
-        Dim U5 As New DataGridTextBoxColumn
-        Dim U6 As New DataGridTextBoxColumn
-        Dim U7 As New DataGridTextBoxColumn
-        Dim U8 As New DataGridTextBoxColumn
-        Dim U9 As New DataGridTextBoxColumn
-        Dim U10 As New DataGridTextBoxColumn
-        Dim U11 As New DataGridTextBoxColumn
+        Dim lMNum As New DataGridTextBoxColumn
+        Dim lName As New DataGridTextBoxColumn
+        Dim lRxFreq As New DataGridTextBoxColumn
+        Dim lRxMode As New DataGridTextBoxColumn
+        Dim lTxShift As New DataGridTextBoxColumn
+        Dim lOffset As New DataGridTextBoxColumn
+        Dim lTnType As New DataGridTextBoxColumn
+        Dim lTnCode As New DataGridTextBoxColumn
+        Dim lFltr As New DataGridTextBoxColumn
+        Dim lNotes As New DataGridTextBoxColumn
         Dim i As Integer
         Me.Text = "CTR-Rcvr " & stVersion
         testLic.LicenseKey = "YOUR-SERIALNET-LICENSE-KEY"
@@ -35,77 +34,77 @@ Partial Public Class CTR
 
         '-Setup GridList TableStyle
         With grdListStyle
-            With U1
+            With lMNum
                 .HeaderText = "M#"
                 ' A column style appears only if its MappingName exactly matches a column name
                 ' added to freqList below.
                 .MappingName = "M#"
                 .Width = 25
             End With
-            .GridColumnStyles.Add(U1)
-            With U2
+            .GridColumnStyles.Add(lMNum)
+            With lName
                 .HeaderText = "Name"
                 .MappingName = "Name"
                 .NullText = ""
                 .Width = 90
             End With
-            .GridColumnStyles.Add(U2)
-            With U3
+            .GridColumnStyles.Add(lName)
+            With lRxFreq
                 .HeaderText = "RxFreq"
                 .MappingName = "RxFreq"
                 .NullText = ""
                 .Width = 70
             End With
-            .GridColumnStyles.Add(U3)
-            With U4
+            .GridColumnStyles.Add(lRxFreq)
+            With lRxMode
                 .HeaderText = "RxMode"
                 .MappingName = "RxMode"
                 .NullText = ""
                 .Width = 50
             End With
-            .GridColumnStyles.Add(U4)
-            With U5
+            .GridColumnStyles.Add(lRxMode)
+            With lTxShift
                 .HeaderText = "TxShift"
                 .MappingName = "TxShift"
                 .NullText = ""
                 .Width = 50
             End With
-            .GridColumnStyles.Add(U5)
-            With U6
+            .GridColumnStyles.Add(lTxShift)
+            With lOffset
                 .HeaderText = "Offset"
                 .MappingName = "Offset"
                 .NullText = ""
                 .Width = 50
             End With
-            .GridColumnStyles.Add(U6)
-            With U7
+            .GridColumnStyles.Add(lOffset)
+            With lTnType
                 .HeaderText = "TnType"
                 .MappingName = "TnType"
                 .NullText = ""
                 .Width = 55
             End With
-            .GridColumnStyles.Add(U7)
-            With U8
+            .GridColumnStyles.Add(lTnType)
+            With lTnCode
                 .HeaderText = "TnCode"
                 .MappingName = "TnCode"
                 .NullText = ""
                 .Width = 45
             End With
-            .GridColumnStyles.Add(U8)
-            With U9
+            .GridColumnStyles.Add(lTnCode)
+            With lFltr
                 .HeaderText = "Fltr"
                 .MappingName = "Fltr"
                 .NullText = ""
                 .Width = 31
             End With
-            .GridColumnStyles.Add(U9)
-            With U10
+            .GridColumnStyles.Add(lFltr)
+            With lNotes
                 .HeaderText = "Notes"
                 .MappingName = "Notes"
                 .NullText = ""
                 .Width = 200
             End With
-            .GridColumnStyles.Add(U10)
+            .GridColumnStyles.Add(lNotes)
         End With
         With freqList
             .Columns.Add("M#")

@@ -153,7 +153,7 @@ CheckRxType:
 
         Dim inResult, inTemp As Integer
         Dim j, m, n As Integer
-        Dim ss As Long
+        Dim lnPeakPos As Long
         Dim blStop As Boolean
         ' Works on a copy, since stRxBuff is cleared at the end.
         Dim stBuff As String = stRxBuff
@@ -431,36 +431,36 @@ AddDigit:
                     ' A sweep is judged once every bin is in since the seek retuned (a bin not yet
                     ' swept holds -1), so a sweep half in shows no false peak.
                     If (cboScanType.SelectedIndex = inScanSeek) And (inScanning < 0) And Not arPCRScope.Contains(-1) Then
-                        Dim deAverage As Single, deMost As Long, m3 As Integer
+                        Dim deAverage As Single, deMost As Long, inAvgAdjust As Integer
                         deAverage = 0
                         deMost = 0
                         Select Case inPCRScopeSamples
                             Case 7
-                                m = 10 : n = 230 : m3 = 1
+                                m = 10 : n = 230 : inAvgAdjust = 1
                             Case 3
-                                m = 64 : n = 176 : m3 = 2
+                                m = 64 : n = 176 : inAvgAdjust = 2
                             Case 2
-                                m = 96 : n = 144 : m3 = 4
+                                m = 96 : n = 144 : inAvgAdjust = 4
                             Case 1
-                                m = 104 : n = 136 : m3 = 7
+                                m = 104 : n = 136 : inAvgAdjust = 7
                         End Select
                         For j = m To 240 - m
                             deAverage = deAverage + Convert.ToInt32(arPCRScope(j))
                             If Convert.ToInt32(arPCRScope(j)) > deMost Then
                                 deMost = Convert.ToInt32(arPCRScope(j))
-                                ss = (j * 220) \ n
+                                lnPeakPos = (j * 220) \ n
                             End If
                         Next
                         ' After the loop j is 240-m+1. With 7 samples, 221 bins are summed and
                         ' divided by 231-10-1 = 220.
-                        deAverage = deAverage / (j - m - m3)
-                        ' The peak must beat the average by more than 5. An ss of 118 to 122
-                        ' counts as centred. Otherwise the offset (ss-120)/120 retunes, e.g. ss =
-                        ' 60 gives -0.5.
+                        deAverage = deAverage / (j - m - inAvgAdjust)
+                        ' The peak must beat the average by more than 5. An lnPeakPos of 118 to 122
+                        ' counts as centred. Otherwise the offset (lnPeakPos-120)/120 retunes, e.g.
+                        ' lnPeakPos = 60 gives -0.5.
                         If deMost > deAverage + 5 Then
-                            If ss < 118 Or ss > 122 Then
+                            If lnPeakPos < 118 Or lnPeakPos > 122 Then
                                 ''rem there's information in the scope, so stop scanning
-                                SetScopeFreq((CSng(ss) - 120) / 120)
+                                SetScopeFreq((CSng(lnPeakPos) - 120) / 120)
                                 inScanning = inScanPause
                             End If
                         End If
@@ -603,7 +603,7 @@ AddDigit:
     End Sub
 
     Private Sub CloseRadio()
-        Dim stMsg(4) As Byte, aa As MsgBoxResult, k As Integer
+        Dim stMsg(4) As Byte, response As MsgBoxResult, k As Integer
         stMsg(0) = &H3
         stMsg(1) = &H3
         stMsg(2) = &H3
@@ -619,8 +619,8 @@ AddDigit:
                 Try
                     If cboModel.Text = "PCR1000" Then
                         If SerialPort.Enabled Then
-                            aa = MsgBox("Turn off PCR1000?", MsgBoxStyle.YesNo, "PCR1000")
-                            If aa = MsgBoxResult.Yes Then
+                            response = MsgBox("Turn off PCR1000?", MsgBoxStyle.YesNo, "PCR1000")
+                            If response = MsgBoxResult.Yes Then
                                 ' J4000 is sent first, then after a 50 delay H100.
                                 TxPCRMsg("J4000")
                                 DelayTime(50)
@@ -630,8 +630,8 @@ AddDigit:
                             ' With the serial port disabled, the question is asked only when
                             ' socRadio is connected.
                             If socRadio.Connected Then
-                                aa = MsgBox("Turn off PCR1000?", MsgBoxStyle.YesNo, "PCR1000")
-                                If aa = MsgBoxResult.Yes Then
+                                response = MsgBox("Turn off PCR1000?", MsgBoxStyle.YesNo, "PCR1000")
+                                If response = MsgBoxResult.Yes Then
                                     TxPCRMsg("J4000")
                                     DelayTime(50)
                                     TxPCRMsg("H100")

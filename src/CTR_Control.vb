@@ -105,7 +105,7 @@ Partial Public Class CTR
         Dim blueBaud As String = ""
         Dim blueSave As MsgBoxResult
 
-        Dim blueCmd As String
+        Dim blueMsg As String
         Dim txPower As String = ""
 
         inpPanel.Enabled = False
@@ -246,19 +246,19 @@ Partial Public Class CTR
                                 ' seconds.
                                 .Enabled = False
 
-                                blueCmd = "Writing to flash."
+                                blueMsg = "Writing to flash."
 
                                 Dim x As Integer
 
                                 For x = 1 To 5
                                     DelayTime(1000)
-                                    blueCmd = blueCmd & "."
-                                    lblBlueProgress.Text = blueCmd
+                                    blueMsg = blueMsg & "."
+                                    lblBlueProgress.Text = blueMsg
                                 Next
 
                                 ' Cleared so the summary below starts empty instead of holding the
                                 ' progress text.
-                                blueCmd = ""
+                                blueMsg = ""
 
                             Case 2 'AirCable
 
@@ -339,24 +339,24 @@ Partial Public Class CTR
                         ' The summary is built from the selections, not from replies from the
                         ' adapter.
                         If Trim(txtBlueName.Text) <> "" Then
-                            blueCmd = "- The name change may not show up in the PPC's Bluetooth list until after the next connect/disconnect cycle." & vbCr & vbCr
+                            blueMsg = "- The name change may not show up in the PPC's Bluetooth list until after the next connect/disconnect cycle." & vbCr & vbCr
                         End If
 
                         If cboBlueBaud.SelectedIndex > 0 Then
-                            blueCmd = blueCmd & "- The unit will operate at " & Convert.ToString(cboBlueBaud.SelectedItem) & " baud when used with non-CTR programs." & vbCr & vbCr
+                            blueMsg = blueMsg & "- The unit will operate at " & Convert.ToString(cboBlueBaud.SelectedItem) & " baud when used with non-CTR programs." & vbCr & vbCr
                         End If
 
                         If cboBlueTxPwr.SelectedIndex > 0 Then
-                            blueCmd = blueCmd & "- The unit's power has been set to " & Convert.ToString(cboBlueTxPwr.SelectedItem) & "." & vbCr & vbCr
+                            blueMsg = blueMsg & "- The unit's power has been set to " & Convert.ToString(cboBlueTxPwr.SelectedItem) & "." & vbCr & vbCr
                         End If
 
                         If cboBluePower.SelectedIndex = 1 Then
-                            blueCmd = blueCmd & "- The unit will operate at normal current drain for AC operation (approx 48 mA idle)."
+                            blueMsg = blueMsg & "- The unit will operate at normal current drain for AC operation (approx 48 mA idle)."
                         ElseIf cboBluePower.SelectedIndex = 2 Then
-                            blueCmd = blueCmd & "- The unit will operate at low current drain for battery operation (approx 2 mA idle)."
+                            blueMsg = blueMsg & "- The unit will operate at low current drain for battery operation (approx 2 mA idle)."
                         End If
 
-                        MessageBox.Show(blueCmd, "Property Update Complete")
+                        MessageBox.Show(blueMsg, "Property Update Complete")
 
                     Catch ex As Exception
                         ' Any failure in the sequence only closes the port. The progress panel is
@@ -710,7 +710,7 @@ GetNextLogEntry:
 
     End Sub
 
-    Private Sub btnDXFilterExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDXFilterOk.Click
+    Private Sub btnDXFilterOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDXFilterOk.Click
 
         pnlDXFilter.Visible = False
         Call SaveIniFile()

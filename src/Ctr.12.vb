@@ -688,7 +688,7 @@ Partial Public Class CTR
     End Sub
 
     Private Sub SetCBOMode(ByVal mode As Byte)
-        Dim inNewBand As Integer
+        Dim inNewMode As Integer
         Dim inPrevBand As Integer
         Select Case cboRadio.SelectedIndex
             Case inYaesu
@@ -696,7 +696,7 @@ Partial Public Class CTR
             Case inKen
 
             Case inIcom
-                inNewBand = Convert.ToInt32(mode)
+                inNewMode = Convert.ToInt32(mode)
         End Select
         Try
             ' The marker stops cboMode_SelectedIndexChanged from sending this mode back to the
@@ -705,7 +705,7 @@ Partial Public Class CTR
             ' Only Icom maps the mode byte straight to a list index. Other radios select index 0.
             ' An index the list does not have throws, and the Catch then leaves the selection
             ' unchanged.
-            cboMode.SelectedIndex = inNewBand
+            cboMode.SelectedIndex = inNewMode
         Catch
         End Try
         cboBand.ValueMember = ""
