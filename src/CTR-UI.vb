@@ -40,7 +40,7 @@ Partial Public Class CTR
                     MsgBox("Failed to open " & .FileName, 0, "File Open Fail")
                     Exit Sub
                 End Try
-                saveStr.WriteLine("" & stDefaultName & " " & stVersion & " Log File (ADIF v1.00 Format)")
+                saveStr.WriteLine(stDefaultName & " " & stVersion & " Log File (ADIF v1.00 Format)")
                 saveStr.WriteLine("CTR is (C)2005 by Alex Example - X0EXA")
                 If txtUser.Text.Length > 0 Then
                     saveStr.WriteLine("Log for Amateur Radio Station " & txtUser.Text)

@@ -443,7 +443,6 @@ Partial Public Class CTR
 						If Not chkOnLine.Checked Then GoTo exit_sub
 						SetSquelch()
 						If Not chkOnLine.Checked Then GoTo exit_sub
-						If Not chkOnLine.Checked Then GoTo exit_sub
 						SetIFShift()
 						If Not chkOnLine.Checked Then GoTo exit_sub
 						If chkAGC.Checked Then
@@ -544,8 +543,7 @@ exit_sub:
 			Dim charBuffer(256) As Char
 			Dim bytesRead As Integer = streamReader.Read(charBuffer, 0, 256)
 			Do While bytesRead > 0
-				Dim tempString As New String(charBuffer, 0, bytesRead)
-				strMsg = strMsg & Microsoft.VisualBasic.UCase(tempString)
+				strMsg = strMsg & Microsoft.VisualBasic.UCase(New String(charBuffer, 0, bytesRead))
 				bytesRead = streamReader.Read(charBuffer, 0, 256)
 			Loop
 
@@ -677,7 +675,7 @@ error_404:
 			If blnConnectError = False Then
 				MsgBox("Unable to find " & callsign & " on QRZ.com", , "Not found")
 			Else
-				MsgBox("Error connecting to QRZ.com to lookup " & CStr(callsign) & "." & vbCr & vbCr & _
+				MsgBox("Error connecting to QRZ.com to lookup " & callsign & "." & vbCr & vbCr & _
 				 "Please check your network connection.", , "Connect error")
 			End If
 		ElseIf blnConnectError = False Then

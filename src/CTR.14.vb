@@ -421,12 +421,12 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                                             If Mid(inputLine, m, 1) <> "^" Then
                                                 stTemp = stTemp & Mid(inputLine, m, 1)
                                             Else 'get station name & add to cboStations list
-                                                cboHistory.Items.Add(CStr(stTemp))
+                                                cboHistory.Items.Add(stTemp)
                                                 stTemp = "" 'reset temp string
                                             End If 'need to handle end of loop
                                         Next
                                     Else 'just read saved station names
-                                        cboHistory.Items.Add(CType(inputLine, String))
+                                        cboHistory.Items.Add(inputLine)
                                     End If
                                 End If
 #End Region
@@ -533,7 +533,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                                             If Mid(inputLine, m, 1) <> "^" Then
                                                 stTemp = stTemp & Mid(inputLine, m, 1)
                                             Else 'get station name & add to cboStations list
-                                                btnBarFreq.Add(CStr(stTemp))
+                                                btnBarFreq.Add(stTemp)
                                                 stTemp = "" 'reset temp frequency string
                                             End If 'need to handle end of loop
                                         Next
@@ -564,7 +564,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                                         ' Missing mode entries default to "AM" up to 12.
                                         If btnBarMode.Count < 12 Then
                                             For m = btnBarMode.Count + 1 To 12
-                                                btnBarMode.Add(CStr("AM"))
+                                                btnBarMode.Add("AM")
                                             Next
                                         End If
                                     End If
@@ -587,7 +587,7 @@ Partial Public Class CTR : Inherits System.Windows.Forms.Form
                                         ' Missing tone entries default to a single space up to 12.
                                         If btnBarTone.Count < 12 Then
                                             For m = btnBarTone.Count + 1 To 12
-                                                btnBarTone.Add(CStr(" "))
+                                                btnBarTone.Add(" ")
                                             Next
                                         End If
                                     End If

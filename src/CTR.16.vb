@@ -249,7 +249,7 @@ Send2TxrEnd:
         With cboListRxMode
             .Items.Clear()
             ' The editor offers the same modes as the main mode list.
-            For X = CInt(0) To cboMode.Items.Count - 1
+            For X = 0 To cboMode.Items.Count - 1
                 .Items.Add(cboMode.Items(X))
             Next
         End With
@@ -257,7 +257,7 @@ Send2TxrEnd:
         ' Load the Header drop down list.
         '
         cboEditListHeader.Items.Clear()
-        For X = CInt(0) To freqList.Rows.Count - 1
+        For X = 0 To freqList.Rows.Count - 1
             ' Header entries read "M#n: name". This assumes the grid has as many rows as freqList.
             cboEditListHeader.Items.Add("M#" & X + 1 & ": " & Trim(Convert.ToString(grdList.Item(X, 1))))
         Next

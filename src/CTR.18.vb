@@ -119,16 +119,14 @@ Partial Public Class CTR
 
 	Private Sub mnuScanSpeed_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuScanSpeed.Click
 		' The keypad opens showing the current value.
-		Dim inpStr As String = Convert.ToString(inScanSpeed)
-		txtFreqInput.Text = Trim(inpStr)
+		txtFreqInput.Text = Trim(Convert.ToString(inScanSpeed))
 		txtKeyPadReturnType.Text = "MNUSCANSPEED"
 		lblKeyPad.Text = "SCAN SPEED (mSEC)"
 		EnableKeyPad()
 	End Sub
 
 	Private Sub mnuSMtrSet_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuSMtrSet.Click
-		Dim inpStr As String = Convert.ToString(inSMtrThreshold)
-		txtFreqInput.Text = Trim(inpStr)
+		txtFreqInput.Text = Trim(Convert.ToString(inSMtrThreshold))
 		txtKeyPadReturnType.Text = "MNUSMTRSET"
 		lblKeyPad.Text = "S-METER THRESHOLD"
 		EnableKeyPad()
@@ -138,8 +136,7 @@ Partial Public Class CTR
 	Private Sub mnuScanPause_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuScanPause.Click
 
 
-		Dim inpStr As String = Convert.ToString(inScanPause)
-		txtFreqInput.Text = Trim(inpStr)
+		txtFreqInput.Text = Trim(Convert.ToString(inScanPause))
 		txtKeyPadReturnType.Text = "MNUSCANPAUSE"
 		lblKeyPad.Text = "SCAN PAUSE (mSEC)"
 		EnableKeyPad()
@@ -350,8 +347,7 @@ Partial Public Class CTR
 
 
 	Private Sub mnuPollSpeed_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPollSpeed.Click
-		Dim inpStr As String = Convert.ToString(inPollSpeed)
-		txtFreqInput.Text = Trim(inpStr)
+		txtFreqInput.Text = Trim(Convert.ToString(inPollSpeed))
 		txtKeyPadReturnType.Text = "MNUPOLLSPEED"
 		lblKeyPad.Text = "POLL SPEED (mSEC)"
 		EnableKeyPad()
@@ -437,7 +433,6 @@ Partial Public Class CTR
 			Cnt = Cnt - 1
 		Loop
 
-		Dim utMode As String
 		For Cnt = 1 To txt.Length
 			utChar = UCase(Mid(txt, Cnt, 1))
 			Select Case utChar
@@ -471,8 +466,7 @@ Partial Public Class CTR
 				' word. A match plays one clip and ends the loop, so "CW" is one clip and not C
 				' then W.
 				Case Else
-					utMode = UCase(txt)
-					Select Case utMode
+					Select Case UCase(txt)
 						Case "LSB"
 							objSound.Play(stRootPath & "LSB.wav")
 							Exit For

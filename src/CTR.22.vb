@@ -42,7 +42,6 @@ Partial Public Class CTR
             Catch
                 Try
                     ' This handles the case of passing in a host name
-                    ' This handles the case of passing in a host name
                     Dim hostAdd As IPHostEntry = Dns.GetHostByName(server)
                     Address = hostAdd.AddressList(0)
                 Catch
@@ -408,12 +407,10 @@ SkipScan:
     End Sub
     Private Sub mnuDXClstrDelAdrs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDXClstrDelAdrs.Click
         Dim selIdx As Integer
-        Dim selItm As String
         Dim yn As MsgBoxResult
         selIdx = cboDXClstrAdrs.SelectedIndex
-        selItm = cboDXClstrAdrs.Text
         If selIdx > -1 Then
-            yn = MsgBox("Delete " + selItm + "?", MsgBoxStyle.YesNo, "Delete Address Entry")
+            yn = MsgBox("Delete " + cboDXClstrAdrs.Text + "?", MsgBoxStyle.YesNo, "Delete Address Entry")
             If yn = MsgBoxResult.Yes Then
                 cboDXClstrAdrs.Items.Remove(cboDXClstrAdrs.Items.Item(cboDXClstrAdrs.SelectedIndex))
                 ' After a delete, the same position stays selected, or the first entry if the last

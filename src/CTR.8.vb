@@ -9,7 +9,7 @@ Partial Public Class CTR
 
 #Region " Windows/GUI Events "
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim strPath, strDir As String
+        Dim strPath As String
         Dim testLic As New License()
         Dim lMNum As New DataGridTextBoxColumn
         Dim lName As New DataGridTextBoxColumn
@@ -29,8 +29,7 @@ Partial Public Class CTR
         ' path. For example, "\Program Files\CTR\CTR.exe" gives stRootPath "\Program Files\CTR\",
         ' with the trailing backslash ready for file names to be appended.
         strPath = New Uri(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase()).LocalPath
-        strDir = System.IO.Path.GetDirectoryName(strPath)
-        stRootPath = strDir & "\"
+        stRootPath = System.IO.Path.GetDirectoryName(strPath) & "\"
 
         '-Setup GridList TableStyle
         With grdListStyle
@@ -122,8 +121,8 @@ Partial Public Class CTR
             .Rows.Add(newRow)
         End With
         With grdList
-            ' The grid stays hidden while its style, source and first row are set, and is shown at
-            ' 141.
+            ' The grid stays hidden while its style, source and first row are set, and is shown
+            ' once they are.
             .Visible = False
             ' Clearing first leaves grdListStyle as the only style on the grid.
             .TableStyles.Clear()
@@ -588,8 +587,8 @@ Partial Public Class CTR
         cboBluePower.Enabled = False
         btnBlueSave.Enabled = False
         tabCtrl.BackColor = Color.Linen
-        ' Each tab copies the colour down the chain from tabCtrl, so changing 570 recolours all of
-        ' them.
+        ' Each tab copies the colour down the chain from tabCtrl, so changing tabCtrl's colour
+        ' recolours all of them.
         tabControl.BackColor = tabCtrl.BackColor
         tabLev.BackColor = tabControl.BackColor
         tabList.BackColor = tabControl.BackColor
@@ -793,8 +792,8 @@ Partial Public Class CTR
         ' Calling it earlier would let the defaults win.
         Call OpenIniFile()
         Call SayTxt("WELCOME")
-        ' The COM and baud menu checks are synced only when boComMode is False, which is set at
-        ' 591 and may then be replaced by the ini load.
+        ' The COM and baud menu checks are synced only when boComMode is False, which is set above
+        ' and may then be replaced by the ini load.
         If boComMode = False Then
             Call SetMnuComCheck(SerialPort.ComPort)
             Call SetMnuBaudCheck(SerialPort.BaudRate)

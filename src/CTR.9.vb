@@ -8,7 +8,6 @@ Partial Public Class CTR
     Private Sub SerialPort_OnRead(ByVal Data As String) Handles SerialPort.OnRead
         Dim bytData() As Byte, k As Integer
         Dim strData As String
-        Dim strTemp As String
 
         bytData = SerialNET.Port.StringToByteArray(Data)
 
@@ -74,8 +73,7 @@ Partial Public Class CTR
                         ''rem gathers individual records
                         For k = 0 To bytData.Length - 1
                             strData = CStr(Chr(bytData(k)))
-                            strTemp = strData
-                            Select Case strTemp
+                            Select Case strData
                                 Case "G", "H", "I", "J", "M", "N"
                                     If stRxBuff.Length = 0 Then
                                         stRxBuff = strData
@@ -151,7 +149,7 @@ CheckRxType:
         Dim stData As String, stTemp As String
         Dim inIntan As Integer
 
-        Dim inResult, inTemp As Integer
+        Dim inResult As Integer
         Dim j, m, n As Integer
         Dim lnPeakPos As Long
         Dim blStop As Boolean
@@ -182,8 +180,7 @@ CheckRxType:
                             stRxType = "FREQ"
                         Case 21
                             ''rem Level report (S, RF or SQ)
-                            inTemp = Asc(Mid(stBuff, 6, 1))
-                            If inTemp = 1 Then
+                            If Asc(Mid(stBuff, 6, 1)) = 1 Then
                                 stRxType = "SQUELCH"
                             Else
                                 stRxType = "SMTR"
@@ -275,7 +272,7 @@ CheckScan:
                                     ' inScanning is -1, while hold applies at any nonzero value.
                                     If (inScanning <> 0) And (cboScanType.SelectedIndex <> inScanScope) And (cboScanType.SelectedIndex <> inScanSeek) Then
                                         Try
-                                            If Convert.ToInt32(prgSMtr.Value) >= inSMtrThreshold Then
+                                            If prgSMtr.Value >= inSMtrThreshold Then
                                                 If mnuSMtrStop.Checked Then
                                                     blStop = True
                                                     Save2DXLog("Scan=Off - S-mtr>=" & inSMtrThreshold, False)

@@ -262,10 +262,8 @@ Partial Public Class CTR
 
                             Case 2 'AirCable
 
-                                Dim abp As Port = SerialPort
-
-                                abp.Write("$$$")
-                                abp.Purge(True, True)
+                                .Write("$$$")
+                                .Purge(True, True)
                                 DelayTime(300)
 
                                 Select Case cboBlueBaud.SelectedIndex
@@ -291,22 +289,22 @@ Partial Public Class CTR
                                 End Select
 
                                 ' This is sent on every save, before the name and baud commands.
-                                abp.Write("ST,255" & vbCr)
-                                abp.Purge(True, True)
+                                .Write("ST,255" & vbCr)
+                                .Purge(True, True)
                                 DelayTime(300)
 
                                 blueName = Trim(txtBlueName.Text)
                                 If blueName.Length > 0 Then
                                     lblBlueProgress.Text = "Saving unit name = " & blueName
-                                    abp.Write("SN," & blueName & vbCr)
-                                    abp.Purge(True, True)
+                                    .Write("SN," & blueName & vbCr)
+                                    .Purge(True, True)
                                     DelayTime(300)
                                 End If
 
                                 If Not blueBaud = "" Then
                                     lblBlueProgress.Text = "Saving Baud Rate =" & cboBlueBaud.Text
-                                    abp.Write("SU," & blueBaud & vbCr)
-                                    abp.Purge(True, True)
+                                    .Write("SU," & blueBaud & vbCr)
+                                    .Purge(True, True)
                                     DelayTime(600)
 
                                     'put live baud rate on top of barrel swipe menu
@@ -316,17 +314,15 @@ Partial Public Class CTR
                                         ' The list item text must convert to an integer. Otherwise
                                         ' the exception goes to the outer Catch, which closes the
                                         ' port with no message.
-                                        Dim tmpBaud As Integer = Convert.ToInt32(cboBlueBaud.Text)
-                                        Call SetMnuBaudCheck(tmpBaud)
+                                        Call SetMnuBaudCheck(Convert.ToInt32(cboBlueBaud.Text))
                                     End With
 
                                 End If
 
-                                abp.Write("R,1" & vbCr)
+                                .Write("R,1" & vbCr)
 
                                 ' No wait follows the reset here, unlike the BlueSMiRF branch.
-                                abp.Enabled = False
-                                abp = Nothing
+                                .Enabled = False
 
                             Case Else
                                 ' A type with no commands closes the port it opened; on-line the
@@ -457,7 +453,7 @@ EndSub:
 GetNextLogEntry:
                     ' Value is 1 or -1 when this runs, so the same line steps forward, or backward
                     ' when the -1 case jumps here.
-                    grdLog.CurrentRowIndex += Convert.ToInt32(hscLogEditSelect.Value)
+                    grdLog.CurrentRowIndex += hscLogEditSelect.Value
                     EditLog()
                 Else
                     If logList.Rows.Count > 0 Then
@@ -673,7 +669,7 @@ GetNextLogEntry:
 
                     ' The keypad return tag is the 1-based slot, a dash and the set mode. Button 3
                     ' on VFO-B in mode 2 gives "9-2".
-                    txtKeyPadReturnType.Text = Convert.ToString(btn + btnOffset) & "-" & setBtn
+                    txtKeyPadReturnType.Text = (btn + btnOffset) & "-" & setBtn
                     lblKeyPad.Text = "SET " & btnVFO.Text & " BUTTON " & btn
 
                     EnableKeyPad()
@@ -750,10 +746,8 @@ GetNextLogEntry:
 
     Public Sub ButtonPressed(ByVal button As Integer)
 
-        ' While offline only Enter (&HD) gets through, so scan mode can still be toggled.
-        If chkOnLine.Checked = False And button <> &HD Then Exit Sub
-
-        Dim activeMode As Integer
+        ' While offline only Enter gets through, so scan mode can still be toggled.
+        If chkOnLine.Checked = False And button <> Keys.Enter Then Exit Sub
 
         Select Case button
 
@@ -776,12 +770,10 @@ GetNextLogEntry:
 
             Case Keys.Up
 
-                activeMode = cboScanType.SelectedIndex
-
                 ' The inScan fields are compared by their current values. A scan type index
                 ' matching any of them steps the coarse bar by LargeChange, and every other index
                 ' moves through memories.
-                Select Case activeMode
+                Select Case cboScanType.SelectedIndex
 
                     Case inScanBand, inScanRange, inScanBeacon, inScanScope, inScanDXClstr
                         if hscCoarse.Value < hscCoarse.Maximum - hscCoarse.LargeChange then
@@ -798,9 +790,7 @@ GetNextLogEntry:
 
             Case Keys.Down
 
-                activeMode = cboScanType.SelectedIndex
-
-                Select Case activeMode
+                Select Case cboScanType.SelectedIndex
                 
                     Case inScanBand, inScanRange, inScanBeacon, inScanScope, inScanDXClstr
                         If hscCoarse.Value > hscCoarse.LargeChange Then
@@ -815,11 +805,11 @@ GetNextLogEntry:
             Case Keys.Enter
                 ToggleScanMode()
 
-            Case 193  'up volume
+            Case KeysHardware.hwBtn1  'up volume
                 vscBand.Value = 1
-            Case 194  'dn volume
+            Case KeysHardware.hwBtn2  'dn volume
                 vscBand.Value = -1
-            Case 195  'volume knob dn
+            Case KeysHardware.hwBtn3  'volume knob dn
                 ' The volume knob steps by LargeChange, clamped to 0 and Maximum.
                 If tbrVolume.Value > tbrVolume.LargeChange Then
                     tbrVolume.Value -= tbrVolume.LargeChange
@@ -827,7 +817,7 @@ GetNextLogEntry:
                     tbrVolume.Value = 0
                 End If
 
-            Case 196   'volume knob up
+            Case KeysHardware.hwBtn4   'volume knob up
                 If tbrVolume.Value < tbrVolume.Maximum - tbrVolume.LargeChange Then
                     tbrVolume.Value += tbrVolume.LargeChange
                 Else

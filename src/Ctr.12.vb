@@ -140,7 +140,7 @@ Partial Public Class CTR
                     ' This is the slider position counted from the band's lower edge. For example,
                     ' 14060000 - 14000000 = 60000, and 60000 \ 1000 = 60. Value must lie between
                     ' Minimum and Maximum or the assignment throws, so Maximum is set first.
-                    inTune = Convert.ToInt32((Convert.ToInt64(lnFreq) - Convert.ToInt64(bandLow(inNewBand))) \ inSliderRes)
+                    inTune = Convert.ToInt32((lnFreq - Convert.ToInt64(bandLow(inNewBand))) \ inSliderRes)
 
                     hscCoarse.Value = inTune
                     Select Case btnVFO.Text
@@ -266,7 +266,7 @@ Partial Public Class CTR
         ' The new entry goes first, so the list is newest-first.
         cboHistory.Items.Clear()
 
-        cboHistory.Items.Add(freq & "     " & Convert.ToString(cboMode.Text))
+        cboHistory.Items.Add(freq & "     " & cboMode.Text)
 
         For inCntr1 = 0 To UBound(stOldHistory) Step 1
             If stOldHistory(inCntr1) <> "" Then
@@ -409,12 +409,12 @@ Partial Public Class CTR
                         cboToneType.SelectedIndex = 0
                         txtDTMF.Text = "No IF Shft above 2.8k"
                         Select Case bytMode
-                            Case 0, 1, 3    'lsb
+                            Case 0, 1, 3    'LSB, USB, CW
                                 If btnCtrlScan.Text = "SCOPE" Then SetScanMode(False)
                                 cboFilter.SelectedIndex = 0
                                 tbrIFShift.Enabled = True
                                 txtDTMF.Text = ""
-                            Case 2  'usb
+                            Case 2  'AM
                                 cboFilter.SelectedIndex = 1
                             Case 4  'FM
                                 cboFilter.SelectedIndex = 2
@@ -437,7 +437,7 @@ Partial Public Class CTR
 
             SetMode(bytMode, stFreq)
             TxFreq(stFreq)
-            ' Restarts the history countdown after a mode change.
+            ' A mode change sets the history timer straight to its maximum.
             inHistoryTimer = inMaxHistoryTimer
             EnableTmrPoll()
 
@@ -551,7 +551,7 @@ Partial Public Class CTR
             .Clear()
             .Add(100000)    'GEN1(0)
             .Add(15000000)  'Gen2(1)
-            .Add(33000000)  'VHF1(2)
+            .Add(33000000)  'Gen3(2)
             .Add(500000)    'AM
             .Add(1800000)   '160 m(4)
             .Add(3500000)   '80
@@ -596,7 +596,7 @@ Partial Public Class CTR
             .Clear()
             .Add(14899990)        'GEN1
             .Add(17999990)        'Gen2    17MHZ
-            .Add(42999990)        'VHF1      43MHz
+            .Add(42999990)        'Gen3      43MHz
             .Add(1299990)         'AM
             .Add(199990)         '160m
             .Add(499990)         '80     
@@ -640,7 +640,7 @@ Partial Public Class CTR
             .Clear()
             .Add(5000000)      'GEN1
             .Add(20000000)      'Gen2
-            .Add(45000000)       'VHF1
+            .Add(45000000)       'Gen3
             .Add(510000)     'AM
             .Add(1810000)      '160 m
             .Add(3510000)      '80 m
