@@ -44,7 +44,7 @@ Public Module CETests
         CheckEqual("WELCOME", Clips(), "clips at start")
         File.Delete(LogPath)
         Rcvr.mnuAnnounceCall.PerformClick()
-        Rcvr.cboScanType.SelectedIndex = 7
+        Rcvr.cboScanType.SelectedIndex = Rcvr.inScanBeacon
         Rcvr.btnCtrlScan.PerformClick()
         Dim beacon As String = Rcvr.lblName.Text.Split(" "c)(0)
         CheckEqual(String.Join(" ", beacon.Select(Function(c) c.ToString())), Clips(), "clips of the beacon " & Rcvr.lblName.Text)
@@ -206,7 +206,7 @@ Public Module CETests
             Rcvr.mnuEnableHdwareBtns.PerformClick()
             Rcvr.cboHistory.Items.AddRange(New Object() {"   9.500.000     AM", "   6.000.000     AM"})
             GoOnLine(radio, port)
-            Rcvr.cboScanType.SelectedIndex = 3
+            Rcvr.cboScanType.SelectedIndex = Rcvr.inScanHistory
             Press("Down")
             Check(radio.Printed("RX K00009500000", 3000), "Down in History did not tune the first entry")
             Press("Up")

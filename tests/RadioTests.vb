@@ -48,7 +48,6 @@ Public Module RadioTests
         Try
             OnLine("14250000:9")
             CheckEqual("Host Adrs=127.0.0.1", Rcvr.mnuComPort.Text, "host address menu")
-            Dim sequence As String = String.Join("|", radio.Lines())
             Tune("14.25")
             Check(radio.Printed("RX K00014250000"), "tuning did not reach the radio")
             Check(WaitFor(Function() Rcvr.lblSMtr.Text = "S9"), "S-meter shows " & Rcvr.lblSMtr.Text)
@@ -239,7 +238,7 @@ Public Module RadioTests
         Try
             Dim port As Integer = FreePort()
             Dim tty As String = Path.Combine(Path.GetTempPath(), "ttyBT" & port)
-            radio = New StandIn("PCR1000", port & "")
+            radio = New StandIn("PCR1000", CStr(port))
             Check(radio.Printed("listening"), "the radio stand-in did not start")
             ' Closing the port ends socat's serial line, as unplugging a cable would: each save
             ' gets a new one.

@@ -76,7 +76,7 @@ Public Module ScanTests
         Try
             Tune("14.2")
             Rcvr.cboSliderRes.SelectedIndex = 15
-            StartScan(0)
+            StartScan(Rcvr.inScanBand)
             Check(TunedTo(14300000) AndAlso TunedTo(14000000) AndAlso TunedTo(14100000), "the scan did not step 100 kHz and wrap: " & String.Join(",", Tunes()))
             Dim t As List(Of Long) = Tunes()
             CheckEqual(14300000L, t(0), "first step")
@@ -97,10 +97,10 @@ Public Module ScanTests
         OnLine("")
         Try
             Tune("14.2")
-            Rcvr.cboScanType.SelectedIndex = 2
+            Rcvr.cboScanType.SelectedIndex = Rcvr.inScanRangeEdit
             Pump(50)
             Check(Rcvr.pnlScanRange.Visible, "Range Edit did not open the range panel")
-            CheckEqual(1, Rcvr.cboScanType.SelectedIndex, "scan type after Range Edit")
+            CheckEqual(Rcvr.inScanRange, Rcvr.cboScanType.SelectedIndex, "scan type after Range Edit")
             Rcvr.txtScanStart.Focus()
             Pump(50)
             KeyPad("14.3")
@@ -114,7 +114,7 @@ Public Module ScanTests
             Check(Not Rcvr.pnlScanRange.Visible, "Cancel left the panel open")
             CheckEqual("88.000.000|108.000.000", Rcvr.txtScanStart.Text.Trim() & "|" & Rcvr.txtScanEnd.Text.Trim(), "range after Cancel")
 
-            Rcvr.cboScanType.SelectedIndex = 2
+            Rcvr.cboScanType.SelectedIndex = Rcvr.inScanRangeEdit
             Rcvr.txtScanStart.Focus()
             Pump(50)
             KeyPad("14.3")
@@ -123,7 +123,7 @@ Public Module ScanTests
             KeyPad("14.303")
             Rcvr.btnScanRangeOK.PerformClick()
             Check(Not Rcvr.pnlScanRange.Visible, "OK left the panel open on a good range")
-            StartScan(1)
+            StartScan(Rcvr.inScanRange)
             Check(WaitFor(Function() Tunes().Count >= 6), "the range scan stalled: " & String.Join(",", Tunes()))
             Dim t As List(Of Long) = Tunes()
             CheckEqual("14300000,14301000,14302000,14303000,14300000,14301000", String.Join(",", t.Take(6)), "range scan steps")
@@ -142,7 +142,7 @@ Public Module ScanTests
                 Dim n As Integer = Rcvr.cboHistory.Items.Count
                 Check(WaitFor(Function() Rcvr.cboHistory.Items.Count > n), f & " did not go into the history")
             Next
-            StartScan(3)
+            StartScan(Rcvr.inScanHistory)
             Check(WaitFor(Function() Tunes().Count >= 6), "the history scan stalled: " & String.Join(",", Tunes()))
             Dim t As List(Of Long) = Tunes()
             For i As Integer = 3 To 5
@@ -171,7 +171,7 @@ Public Module ScanTests
         Try
             SaveToList("7.04", "A", True)
             SaveToList("14.25", "B", False)
-            StartScan(4)
+            StartScan(Rcvr.inScanList)
             Check(WaitFor(Function() Tunes().Count >= 6), "the list scan stalled: " & String.Join(",", Tunes()))
             Dim t As List(Of Long) = Tunes()
             CheckEqual("5000000,7040000,14250000", String.Join(",", t.Take(3).OrderBy(Function(x) x)), "entries tuned in a round")
@@ -186,7 +186,7 @@ Public Module ScanTests
         Try
             SaveToList("7.04", "A", True)
             SaveToList("14.25", "C", True)
-            StartScan(5)
+            StartScan(Rcvr.inScanListPriority)
             Check(WaitFor(Function() Tunes().Count >= 6), "the priority scan stalled: " & String.Join(",", Tunes()))
             Dim t As List(Of Long) = Tunes()
             CheckEqual("14250000,7040000", String.Join(",", t.Distinct().OrderBy(Function(x) -x)), "entries tuned (WWV-5 has no '*')")
@@ -214,7 +214,7 @@ Public Module ScanTests
             Check(cluster.Printed("(login): K1ABC"), "the call did not reach the cluster")
 
             Rcvr.tabCtrl.SelectedIndex = 0
-            StartScan(6)
+            StartScan(Rcvr.inScanDXClstr)
             CheckEqual("DX", Rcvr.btnCtrlScan.Text, "button while waiting for spots")
             CheckEqual("Waiting for DX Cluster", Rcvr.lblNotes.Text, "note while waiting")
             Rcvr.tabCtrl.SelectedIndex = 4
@@ -248,7 +248,7 @@ Public Module ScanTests
 
     Private Sub BeaconScan()
         StartProgram()
-        Rcvr.cboScanType.SelectedIndex = 7
+        Rcvr.cboScanType.SelectedIndex = Rcvr.inScanBeacon
         Rcvr.btnCtrlScan.PerformClick()
         CheckEqual("BECN", Rcvr.btnCtrlScan.Text, "button in beacon mode")
         CheckEqual("28.200.000|CW", Rcvr.txtFreq.Text.Trim() & "|" & Rcvr.cboMode.Text, "beacon band from a band below them")
@@ -290,7 +290,7 @@ Public Module ScanTests
         Try
             Tune("146.5")
             Rcvr.cboSliderRes.SelectedIndex = 4
-            StartScan(8)
+            StartScan(Rcvr.inScanScope)
             Check(Radio.Printed("RX ME0000100012800000000005000"), "the scope was not turned on with 256 steps of 5 kHz")
             Check(Rcvr.pnlScope.Visible, "the scope is not shown")
             CheckEqual("SCOPE", Rcvr.btnCtrlScan.Text, "button")
@@ -336,7 +336,7 @@ Public Module ScanTests
         Try
             Tune("146.0")
             Rcvr.cboSliderRes.SelectedIndex = 2
-            StartScan(9)
+            StartScan(Rcvr.inScanSeek)
             Check(Radio.Printed("RX ME00001"), "the scope was not turned on")
             Check(WaitFor(Function() Rcvr.inScanning > 0, 15000), "the seek did not stop on the carrier: " & String.Join(",", Tunes()))
             Dim f As Long = Hz(Rcvr.txtFreq.Text)
@@ -354,7 +354,7 @@ Public Module ScanTests
         Rcvr.cboSliderRes.SelectedIndex = 2
         ' A report from the last frequency must not stop the new scan at once.
         Check(WaitFor(Function() Rcvr.prgSMtr.Value = 0), "the S-meter did not settle off the signals")
-        StartScan(0)
+        StartScan(Rcvr.inScanBand)
     End Sub
 
     ''' <summary>Pumps until the radio is tuned to hz; the frequencies shown while the scan paused.</summary>
@@ -428,7 +428,7 @@ Public Module ScanTests
             CheckEqual("Scan Speed=500 mS", Rcvr.mnuScanSpeed.Text, "menu after a refused speed")
             Tune("14.0")
             Choose(Rcvr.mnuScanSpeed, "4000")
-            StartScan(0)
+            StartScan(Rcvr.inScanBand)
             Pump(1500)
             Check(Tunes().Count <= 1, "steps at 4000 ms: " & Tunes().Count)
             Choose(Rcvr.mnuScanSpeed, "200")
@@ -448,7 +448,7 @@ Public Module ScanTests
             Check(Rcvr.mnuSaveScanActivity.Checked, "the menu is not checked")
             Rcvr.mnuUnSqStop.PerformClick()
             Tune("14.1")
-            StartScan(0)
+            StartScan(Rcvr.inScanBand)
             Check(TunedTo(14102000), "no scan")
             Rcvr.btnCtrlScan.PerformClick()
             Pump(500)
@@ -460,7 +460,7 @@ Public Module ScanTests
             Rcvr.mnuSMtrPause.PerformClick()
             Tune("14.24")
             Rcvr.cboSliderRes.SelectedIndex = 8
-            StartScan(0)
+            StartScan(Rcvr.inScanBand)
             CheckEqual("  14.280.000", String.Join("|", PausesUntil(14300000)), "channels paused")
             Rcvr.btnCtrlScan.PerformClick()
             CheckEqual("  14.280.000", String.Join("|", list.Rows.Cast(Of DataRow)().Skip(1).Select(Function(r) r(2))), "channels kept")

@@ -29,12 +29,12 @@ Public Class Radio
     ''' <summary>DTMF digits as the radio codes them (0-9, A-D, E for *, F for #).</summary>
     Public DtmfCodes As String = ""
 
-    ''' <summary>The tuned state is kept across connections.</summary>
+    ' The tuned state is kept across connections.
     Public FreqHz As Long = 0
     Public Mode As String = "05"
     Public Filter As Integer = 2
 
-    ''' <summary>The rest is reset for each new connection.</summary>
+    ' The rest is reset for each new connection.
     Public PowerOn As Boolean
     Public Reporting As Boolean
     Public ScopeOn As Boolean
@@ -75,7 +75,7 @@ Public Class Radio
                 Reporting = False
                 Return Ack(True)
             Case "G301"
-                ''' G301 itself is not answered.
+                ' G301 itself is not answered.
                 Reporting = True
                 Return ""
             Case "G4?"
