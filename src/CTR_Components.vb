@@ -8,6 +8,9 @@ Imports System.Drawing.Color
 Imports System.Environment
 Imports Microsoft.VisualBasic
 Imports Microsoft.Win32
+Imports ctrCommon.Utility
+Imports System.Text.ASCIIEncoding
+Imports CTR_Rcvr.clsOzyModemF
 
 #End Region
 
